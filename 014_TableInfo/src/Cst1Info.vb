@@ -252,6 +252,8 @@ Public Class Cst1Info
         Dim sName As String
         ' Cleared before the loop so that repeated calls rebuild the key instead of appending to
         ' the previous one.
+        ' onlyid is one of its own keys here: it keeps the value it was given.
+        If Array.IndexOf(aItem, "onlyid") >= 0 Then Exit Sub
         _onlyid.value = ""
         For Each sName In aItem
             _onlyid.value += getValue(sName)

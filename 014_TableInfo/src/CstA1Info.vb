@@ -329,6 +329,8 @@ Public Class CstA1Info
         Dim [aS]() As String = S.Split(","c)
         Dim oS As String
 
+        ' onlyid is one of its own keys here: it keeps the value it was given.
+        If Array.IndexOf([aS], "onlyid") >= 0 Then Exit Sub
         _onlyid.value = ""
         For Each oS In [aS]
             _onlyid.value += getValue(oS)

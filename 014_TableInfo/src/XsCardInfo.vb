@@ -218,6 +218,8 @@ Public Class XsCardInfo
         Dim sAoidList() As String
         Dim sAoid As String
         sAoidList = sOnlyidList.Split(",")
+        ' onlyid is one of its own keys here: it keeps the value it was given.
+        If Array.IndexOf(sAoidList, "onlyid") >= 0 Then Exit Sub
         _onlyid.value = ""
         For Each sAoid In sAoidList
 

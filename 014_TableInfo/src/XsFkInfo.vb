@@ -260,6 +260,8 @@ Public Class XsFkInfo
         Dim sOnlyId As String() = sOnlyidList.Split(","c)
         ' onlyid is reset before the loop, so each call builds it again from the current field
         ' values.
+        ' onlyid is one of its own keys here: it keeps the value it was given.
+        If Array.IndexOf(sOnlyId, "onlyid") >= 0 Then Exit Sub
         _Onlyid.value = ""
         For Each sValue As String In sOnlyId
             _Onlyid.value += getValue(sValue)

@@ -706,14 +706,16 @@ Public Sub SetDateTime()
     _chgtime.isChanged = False
 End Sub
 ''' <summary>
-''' With GetOnlyId returning "ny,onlyid", onlyid is emptied first and then rebuilt by concatenating
-''' the values in list order. Its own term therefore adds "", so onlyid ends equal to ny: ny "A7"
-''' gives onlyid "A7". Clearing first keeps an old onlyid from being appended to itself.
+''' With GetOnlyId returning "ny,onlyid", onlyid is a key of its own and is left as it is, so the
+''' insert writes the onlyid that CheckString looked for. A key list without onlyid rebuilds it by
+''' concatenating the values in list order.
 ''' </summary>
 Public Sub SetOnlyId()
 Dim s = GetOnlyId()
 Dim ss() As String = s.Split(",")
 Dim oneitem As String
+        ' onlyid is one of its own keys here: it keeps the value it was given.
+        If Array.IndexOf(ss, "onlyid") >= 0 Then Exit Sub
         _OnlyId.value = ""
         ' An unknown name in the list makes getValue return Nothing and adds nothing.
         For Each oneitem In ss

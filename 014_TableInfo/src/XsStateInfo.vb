@@ -316,6 +316,8 @@ Public Class XsStateInfo
 	Public Sub SetOnlyId()
 		Dim aOnlyId() As String = GetOnlyId.Split(",")
 		Dim sOnlyid As String
+		' onlyid is one of its own keys here: it keeps the value it was given.
+		If Array.IndexOf(aOnlyId, "onlyid") >= 0 Then Exit Sub
 		_onlyid.value = ""
 		For Each sOnlyid In aOnlyId
 			_onlyid.value += getValue(sOnlyid)
