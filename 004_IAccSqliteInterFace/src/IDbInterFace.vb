@@ -8,6 +8,10 @@ Public Enum E_SetMode As Integer
     DATA = 0
     XS = 1
     XSShared = 2
+    ' Other names the backends use for the same modes.
+    Normal = 0
+    SharedXs = 2
+    Mode_Share = 2
 End Enum
 ''' <summary>
 ''' Progress messages arrive as one string per call; the handler is supplied through setVposShowXx.

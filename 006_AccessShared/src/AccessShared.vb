@@ -181,13 +181,13 @@ Public Class AccessShared
         End Set
     End Property
 
-    Public ReadOnly Property TableColumnsList() Implements IDbInterFace.TableColumnsList
+    Public ReadOnly Property TableColumnsList()
         Get
             Return _TableColumnsList
         End Get
     End Property
 
-    Public ReadOnly Property TableIndexsList() Implements IDbInterFace.TableIndexsList
+    Public ReadOnly Property TableIndexsList()
         Get
             Return _TableIndexsList
         End Get
@@ -210,12 +210,12 @@ Public Class AccessShared
         End Get
     End Property
 
-    Public ReadOnly Property ConnectionString() Implements IDbInterFace.ConnectionString
+    Public ReadOnly Property ConnectionString()
         Get
             Return "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & DatabaseFullPath
         End Get
     End Property
-    Public Property Connection() As OleDbConnection Implements IDbInterFace.Connection
+    Public Property Connection() As OleDbConnection
         Get
             Return _connection
         End Get
@@ -223,7 +223,7 @@ Public Class AccessShared
             _connection = value
         End Set
     End Property
-    Public Property AdoConnection() As ADODB.Connection Implements IDbInterFace.AdoConnection
+    Public Property AdoConnection() As ADODB.Connection
         Get
             Return _AdoConnection
         End Get
@@ -396,6 +396,22 @@ Public Class AccessShared
                 Return ADOX.DataTypeEnum.adVarWChar
         End Select
     End Function
+    ''' <summary>
+    ''' The DATA_TYPE code of the OLE DB Columns rowset as a type name that GetAdoxDataType reads back:
+    ''' whole numbers INT, other numbers NUMERIC, dates DATETIME, anything else NVARCHAR.
+    ''' </summary>
+    Private Function GetAccessDataType(ByVal nDataType As Integer) As String
+        Select Case nDataType
+            Case 2, 3, 16, 17, 18, 19, 20, 21
+                Return "INT"
+            Case 4, 5, 6, 14, 131, 139
+                Return "NUMERIC"
+            Case 7, 133, 134, 135
+                Return "DATETIME"
+            Case Else
+                Return "NVARCHAR"
+        End Select
+    End Function
 
     ''' <summary>
     ''' Only the literal text "F*" is removed from the name. The structure table is then matched
@@ -531,7 +547,7 @@ Public Class AccessShared
     ''' Returns each index name once, in first-seen order. Because Select ignores case, names
     ''' differing only in case collapse into one.
     ''' </summary>
-    Public Function MakeIndexName() As DataTable Implements IDbInterFace.MakeIndexName
+    Public Function MakeIndexName() As DataTable
         Dim dAfter As New DataTable
         dAfter.Columns.Add("index_name", GetType(String))
         Dim dFind() As DataRow = Nothing
@@ -547,7 +563,7 @@ Public Class AccessShared
         Return dAfter
     End Function
 
-    Public Function CreateIndexTableLikeSql() As DataTable Implements IDbInterFace.CreateIndexTableLikeSql
+    Public Function CreateIndexTableLikeSql() As DataTable
         Dim dTab As New DataTable
         dTab.TableName = "T_Indexs"
         dTab.Columns.Add("Table_name", GetType(String))
@@ -559,7 +575,7 @@ Public Class AccessShared
         Return dTab
     End Function
 
-    Public Function CreateStruTableLikeSql() As DataTable Implements IDbInterFace.CreateStruTableLikeSql
+    Public Function CreateStruTableLikeSql() As DataTable
         Dim dData As New DataTable
         dData.Columns.Add("table_name", GetType(String))
         dData.Columns.Add("field_name", GetType(String))
@@ -573,7 +589,7 @@ Public Class AccessShared
     ''' in schema order, for example "A,B". The unique and primary flags come from the last column
     ''' row of that index.
     ''' </summary>
-    Public Sub MakeIndexLikeSql(ByVal sTableName As String, ByRef dTab As DataTable) Implements IDbInterFace.MakeIndexLikeSql
+    Public Sub MakeIndexLikeSql(ByVal sTableName As String, ByRef dTab As DataTable)
         FillTableIndexsList(sTableName)
         Dim tName As DataTable = MakeIndexName()
         Dim dFind() As DataRow = Nothing
@@ -611,7 +627,7 @@ Public Class AccessShared
     ''' _TableColumnsList is refilled for each table before it is handed to SyncTable, because it
     ''' only ever holds one table's columns.
     ''' </summary>
-    Public Sub Copy_StruIndex_to(ByVal sPath As String, ByVal sDbName As String) Implements IDbInterFace.Copy_StruIndex_to
+    Public Sub Copy_StruIndex_to(ByVal sPath As String, ByVal sDbName As String)
         Dim sOther As New AccessShared
         sOther.Path = sPath
         sOther.DbName = sDbName
@@ -766,7 +782,7 @@ Public Class AccessShared
             Me.CloseSmart(dOpenBySmart)
         End Try
     End Sub
-    Public Function CheckIndexHave(ByVal sTableName As String, ByVal sIndexName As String) As Boolean Implements IDbInterFace.CheckIndexHave
+    Public Function CheckIndexHave(ByVal sTableName As String, ByVal sIndexName As String) As Boolean
         Dim tRight As DataTable = Nothing
         Dim restriction(3) As String
         Dim dOpenBySmart As Boolean = False
@@ -785,7 +801,7 @@ Public Class AccessShared
         If tRight.Rows.Count <= 0 Then Return False
         Return True
     End Function
-    Public Function GetTablesIndex(ByVal sTableName As String) As DataTable Implements IDbInterFace.GetTablesIndex
+    Public Function GetTablesIndex(ByVal sTableName As String) As DataTable
         Dim dTables As DataTable = Nothing
         Dim restriction(3) As String
         Dim dOpenBySmart As Boolean = False
@@ -800,7 +816,7 @@ Public Class AccessShared
         Return dTables
     End Function
 #End Region
-    Public Function GetTableColumns(ByVal tablename As String) As DataTable Implements IDbInterFace.GetTableColumns
+    Public Function GetTableColumns(ByVal tablename As String) As DataTable
         Dim dTables As DataTable = Nothing
         Dim dOpenBySmart As Boolean = False
         Try
@@ -839,7 +855,7 @@ Public Class AccessShared
             Me.CloseSmart(dOpenBySmart)
         End Try
     End Function
-    Public Function GetTableNames() As DataTable Implements IDbInterFace.GetTableNames
+    Public Function GetTableNames() As DataTable
         Dim dTables As DataTable = Nothing
         Dim dOpenBySmart As Boolean = False
         Try
@@ -885,7 +901,7 @@ Public Class AccessShared
     ''' "length" takes the character maximum length, or the numeric precision when that is null.
     ''' Numws defaults to 0 when the scale is null.
     ''' </summary>
-    Public Sub FillTableColumnsList(ByVal sTableName As String) Implements IDbInterFace.FillTableColumnsList
+    Public Sub FillTableColumnsList(ByVal sTableName As String)
         If _TableColumnsList Is Nothing Then
             CreateTableColumnslist()
         Else
@@ -912,7 +928,7 @@ Public Class AccessShared
 
 #Region "生成MIndex表及索引数据表"
     '生成MIndex表及索引数据表
-    Public Sub MakeStruTableLikeSql(ByVal sTableName As String, ByRef dTab As DataTable) Implements IDbInterFace.MakeStruTableLikeSql
+    Public Sub MakeStruTableLikeSql(ByVal sTableName As String, ByRef dTab As DataTable)
         ' Appends to dTab without clearing it, so calling this for several tables collects all
         ' their columns in one table.
         Dim dTableColumn As DataTable = Me.GetTableColumns(sTableName)
@@ -934,7 +950,7 @@ Public Class AccessShared
     ''' <param name="sTableName"></param>
     ''' <remarks></remarks>
 
-    Public Sub FillTableIndexsList(ByVal sTableName As String) Implements IDbInterFace.FillTableIndexsList
+    Public Sub FillTableIndexsList(ByVal sTableName As String)
         If _TableIndexsList Is Nothing Then
             CreateTableIndexsList()
         Else
@@ -970,7 +986,7 @@ Public Class AccessShared
     ''' <param name="dTableName"></param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Function BulkExportToAccess(ByVal dtOutData As DataTable, ByVal dTableName As String, ByVal configPath As String) As Boolean Implements IDbInterFace.BulkExportToAccess
+    Public Function BulkExportToAccess(ByVal dtOutData As DataTable, ByVal dTableName As String, ByVal configPath As String) As Boolean
         ' Writes rows one at a time through DAO. The field objects are resolved from column names
         ' only while no row has been saved yet, and then reused. Every column of dtOutData must
         ' therefore exist in the target table under the same name.
@@ -1009,9 +1025,9 @@ Public Class AccessShared
             opDatabase.Close()
             Return True
         Catch ex As Exception
-            WriteFile(_LogFile, "【MakeRunAllInsert】SynRunSqlMoRe cData" & vbCrLf & ex.Message)
+            WriteFile("【MakeRunAllInsert】SynRunSqlMoRe cData" & vbCrLf & ex.Message, "APP")
             If ex.InnerException Is Nothing = False Then
-                WriteFile(_LogFile, "【Inner】" & vbCrLf & ex.InnerException.Message)
+                WriteFile("【Inner】" & vbCrLf & ex.InnerException.Message, "APP")
             End If
             Return False
         Finally
@@ -1119,7 +1135,7 @@ Public Class AccessShared
             Next
             Return True
         Catch ex As Exception
-            WriteFile(_LogFile, "【DataTable2CSV】" & vbCrLf & ex.Message)
+            WriteFile("【DataTable2CSV】" & vbCrLf & ex.Message, "APP")
             Return False
         Finally
             If writer Is Nothing = False Then
@@ -1498,7 +1514,7 @@ Public Class AccessShared
     ''' <summary>
     ''' Reads at most one row. Returns Nothing when the query returns no rows.
     ''' </summary>
-    Public Function getOneDataRow(ByVal sSql As String) As DataRow Implements IDbInterFace.getOneDataRow
+    Public Function getOneDataRow(ByVal sSql As String) As DataRow
         Dim sCmd As OleDbCommand
         Dim sReader As OleDbDataReader = Nothing
         sCmd = Nothing
@@ -1570,7 +1586,7 @@ Public Class AccessShared
     ''' Uses the current connection as it is and never opens it, so the caller must open it first.
     ''' Errors are shown in a message box, not thrown, and an empty table is returned.
     ''' </summary>
-    Public Function GetDataTableNoOpen(ByVal sSql As String, Optional ByVal sSetTableName As String = "Table") As DataTable Implements IDbInterFace.GetDataTableNoOpen
+    Public Function GetDataTableNoOpen(ByVal sSql As String, Optional ByVal sSetTableName As String = "Table") As DataTable
         Dim dAdapter As OleDbDataAdapter = Nothing
         Dim dTab As New DataTable
         Dim dataCount As Integer = 0
@@ -1596,7 +1612,7 @@ Public Class AccessShared
     ''' The SELECT is executed, and only the reader's schema table, with one row per result column,
     ''' is returned.
     ''' </summary>
-    Public Function GetTableFieldSize(ByVal sSelect As String) As DataTable Implements IDbInterFace.GetTableFieldSize
+    Public Function GetTableFieldSize(ByVal sSelect As String) As DataTable
         Dim cmd As OleDbCommand = Nothing
 
         Dim reader As OleDbDataReader = Nothing
@@ -1625,7 +1641,7 @@ Public Class AccessShared
     ''' <param name="sPath"></param>
     ''' <param name="sDbName"></param>
     ''' <remarks></remarks>
-    Public Sub SyncMdbByNy(ByVal sPath As String, ByVal Stru_Index_File As String, ByVal sDbName As String) Implements IDbInterFace.SyncMdbByNy
+    Public Sub SyncMdbByNy(ByVal sPath As String, ByVal Stru_Index_File As String, ByVal sDbName As String)
         If My.Computer.FileSystem.FileExists(Stru_Index_File) = False Then
             Exit Sub
         End If
@@ -1696,7 +1712,7 @@ Public Class AccessShared
     ''' adds an empty statement that is executed too.
     ''' </summary>
     Public Function GetDataSetNoOpen(ByVal sSql As String, _
-                             Optional ByVal sTableNames() As String = Nothing) As DataSet Implements IDbInterFace.GetDataSetNoOpen
+                             Optional ByVal sTableNames() As String = Nothing) As DataSet
 
         Dim dAdapter As OleDbDataAdapter = Nothing
         Dim dSet As New DataSet
@@ -1826,7 +1842,7 @@ Public Class AccessShared
     ''' moves the compacted file into its place. Jet needs the file closed for compacting, including
     ''' by this instance's own connection.
     ''' </summary>
-    Public Function Compact_MDBv2() As Boolean Implements IDbInterFace.Compact_MDBv2
+    Public Function Compact_MDBv2() As Boolean
         CopyFileToOther()
         Dim sPath As String = DatabaseFullPath
         Dim oJet As New JRO.JetEngineClass
@@ -1922,9 +1938,9 @@ Public Class AccessShared
                 objProcess = Nothing
             End If
         Catch ex As Exception
-            WriteFile(_LogFile, "RunBatFile" + vbCrLf & ex.Message)
+            WriteFile("RunBatFile" + vbCrLf & ex.Message, "APP")
             If ex.InnerException Is Nothing = False Then
-                WriteFile(_LogFile, "【Inner】" & vbCrLf & ex.InnerException.Message)
+                WriteFile("【Inner】" & vbCrLf & ex.InnerException.Message, "APP")
             End If
         Finally
             If objSI Is Nothing = False Then objSI = Nothing

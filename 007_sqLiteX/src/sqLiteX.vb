@@ -16,7 +16,7 @@ Public Class sqLiteX
     Private ssLogFile As String = ""
     Private o_Mode As IAccSqliteInterFace.E_SetMode = IAccSqliteInterFace.E_SetMode.Normal
 
-    Public Property setVposShowXx() As IAccSqliteInterFace.d_ShowPosXx Implements IAccSqliteInterFace.IDbInterFace._setVposShowXx
+    Public Property setVposShowXx() As IAccSqliteInterFace.d_ShowPosXx Implements IAccSqliteInterFace.IDbInterFace.setVposShowXx
     Private _Stru_Index_File As String
 
     Public Property _mode() As IAccSqliteInterFace.E_SetMode Implements IAccSqliteInterFace.IDbInterFace._mode
@@ -299,9 +299,9 @@ Public Class sqLiteX
         End Try
     End Sub
 
-    Public Function getDataTable(ByVal sSql As String, ByVal dCon As SQLiteConnection, Optional ByVal sSetTableName As String = "Table") As DataTable Implements IAccSqliteInterFace.IDbInterFace.getDataTable
+    Public Function getDataTable(ByVal sSql As String, ByVal dCon As SQLiteConnection, Optional ByVal sSetTableName As String = "Table") As DataTable
         Dim dSqliteAdapter As New System.Data.SQLite.SQLiteDataAdapter
-        Dim dTable As New DataTable
+        Dim dTable As New DataTable(sSetTableName)
         Try
             dSqliteAdapter = New System.Data.SQLite.SQLiteDataAdapter(sSql, dCon)
             dSqliteAdapter.Fill(dTable)
@@ -337,7 +337,7 @@ Public Class sqLiteX
         Dim sChkNames As String = ""
         Dim lClose As Boolean = False
         Try
-            For Each ss As String In sTableNames
+            For Each ss As String In If(sTableNames, New String() {})
                 sChkNames = sChkNames & ss & ","
             Next
             ' Joins the names with ",". {"A","B"} becomes "A,B", so a name that contains a comma
@@ -355,7 +355,7 @@ Public Class sqLiteX
         End Try
     End Function
 
-    Public Function getDataSet(ByVal sSql As String, ByVal dCon As SQLiteConnection, Optional ByVal sTableNames As String = "") As DataSet Implements IAccSqliteInterFace.IDbInterFace.getDataSet
+    Public Function getDataSet(ByVal sSql As String, ByVal dCon As SQLiteConnection, Optional ByVal sTableNames As String = "") As DataSet
         Dim dSqliteAdapter As New System.Data.SQLite.SQLiteDataAdapter
         Dim dSet As New DataSet
 
@@ -413,7 +413,7 @@ Public Class sqLiteX
             CloseSmart(bCanClose)
         End Try
     End Function
-    Public Function RunSqlIud(ByVal sSql As String, ByVal dCon As SQLiteConnection, Optional ByVal dUseTransaction As Boolean = False) As Boolean Implements IAccSqliteInterFace.IDbInterFace.RunSqlIud
+    Public Function RunSqlIud(ByVal sSql As String, ByVal dCon As SQLiteConnection, Optional ByVal dUseTransaction As Boolean = False) As Boolean
         Dim sqliteCmd As SQLiteCommand = Nothing
         Dim sqliteTran As SQLiteTransaction = Nothing
         Try
@@ -440,7 +440,7 @@ Public Class sqLiteX
         Dim bCanClose As Boolean = False
         Try
             bCanClose = OpenSmart()
-            sReturn = RunOneOne(sSql, Connection, "V")
+            sReturn = RunOneOne(sSql, Connection, sMode)
             Return sReturn
         Catch ex As Exception
             If Not ex.InnerException Is Nothing Then WriteFile("【Inner】" & vbCrLf & ex.InnerException.Message)
@@ -451,7 +451,7 @@ Public Class sqLiteX
             CloseSmart(bCanClose)
         End Try
     End Function
-    Public Function RunOneOne(ByVal sSql As String, ByVal dCon As SQLiteConnection, Optional ByVal sMode As String = "V") As String Implements IAccSqliteInterFace.IDbInterFace.RunOneOne
+    Public Function RunOneOne(ByVal sSql As String, ByVal dCon As SQLiteConnection, Optional ByVal sMode As String = "V") As String
         Dim sqliteCmd As SQLiteCommand = Nothing
         Try
             sqliteCmd = New SQLiteCommand(sSql, dCon)
@@ -507,7 +507,7 @@ Public Class sqLiteX
         If sRet = "Y" Then Return True Else Return False
     End Function
 
-    Public Function CheckIndexExist(ByVal sTableName As String, ByVal sIndexName As String) As Boolean Implements IAccSqliteInterFace.IDbInterFace.CheckIndexExist
+    Public Function CheckIndexExist(ByVal sTableName As String, ByVal sIndexName As String) As Boolean
         Dim sRet As String = ""
         Dim sSql As String = "select 'Y' from sqlite_master where type='index' and upper(tbl_name)=upper('" & Replace(sTableName, "'", "''") & "') and upper(name)=upper('" & Replace(sIndexName, "'", "''") & "') order by name"
         sRet = RunOneOne(sSql)
@@ -546,7 +546,7 @@ Public Class sqLiteX
         End Try
     End Function
 
-    Public Function RunSqlMore(ByVal dRunTable As DataTable, ByVal dCon As SQLiteConnection, Optional ByVal dUseTransaction As Boolean = True) As Boolean Implements IAccSqliteInterFace.IDbInterFace.RunSqlMore
+    Public Function RunSqlMore(ByVal dRunTable As DataTable, ByVal dCon As SQLiteConnection, Optional ByVal dUseTransaction As Boolean = True) As Boolean
         Dim sqliteCmd As SQLiteCommand = Nothing
         Dim ixRow As Integer = 1
         Dim kkCount As Integer = dRunTable.Rows.Count
@@ -584,7 +584,7 @@ Public Class sqLiteX
             If sqliteTran IsNot Nothing Then sqliteTran.Dispose()
         End Try
     End Function
-    Public Sub truncataTable(ByVal sTabname As String) Implements IAccSqliteInterFace.IDbInterFace.truncataTable
+    Public Sub truncataTable(ByVal sTabname As String)
         ' The table name is inserted unquoted. DELETE without WHERE removes every row but keeps
         ' the table and its indexes.
         Dim sdel As String = "delete from @TABLENAME@"
@@ -607,7 +607,7 @@ Public Class sqLiteX
             CloseSmart(bCanClose)
         End Try
     End Function
-    Public Function CheckAndRun(ByVal sSqlCheck As String, ByVal sSqlHaveRun As String, ByVal sSqlNoHaveRun As String, ByVal dCon As SQLiteConnection, Optional ByVal dUseTransaction As Boolean = True) As Boolean Implements IAccSqliteInterFace.IDbInterFace.CheckAndRun
+    Public Function CheckAndRun(ByVal sSqlCheck As String, ByVal sSqlHaveRun As String, ByVal sSqlNoHaveRun As String, ByVal dCon As SQLiteConnection, Optional ByVal dUseTransaction As Boolean = True) As Boolean
         Dim lRet As Boolean = False
         Dim sqliteCmd As SQLiteCommand = Nothing
         Dim lHave As Boolean
@@ -716,7 +716,7 @@ Public Class sqLiteX
         End Try
     End Function
 
-    Public Function CheckAndRunMore(ByVal dCheckRunTable As DataTable, ByVal dCon As SQLiteConnection, Optional ByVal dUseTransaction As Boolean = True) As Boolean Implements IAccSqliteInterFace.IDbInterFace.CheckAndRunMore
+    Public Function CheckAndRunMore(ByVal dCheckRunTable As DataTable, ByVal dCon As SQLiteConnection, Optional ByVal dUseTransaction As Boolean = True) As Boolean
         Dim sqliteCmd As SQLiteCommand = Nothing
         Dim lHave As Boolean
         Dim sSql As String = ""
@@ -788,7 +788,7 @@ Public Class sqLiteX
             If sqliteTran IsNot Nothing Then sqliteTran.Dispose()
         End Try
     End Function
-    Public Sub xsPath(ByVal sPath As String) Implements IAccSqliteInterFace.IDbInterFace.xsPath
+    Public Sub xsPath(ByVal sPath As String)
         _XsPath = sPath
 
     End Sub
@@ -1003,7 +1003,7 @@ Public Class sqLiteX
 
         myTable.Dispose()
     End Sub
-    Public Function getIndexFields(ByVal sTableName As String, ByVal sIndex As String) As String Implements IAccSqliteInterFace.IDbInterFace.getIndexFields
+    Public Function getIndexFields(ByVal sTableName As String, ByVal sIndex As String) As String
         Dim myTable As DataTable = GetDataTable("PRAGMA INDEX_info('" & Replace(sIndex, "'", "''") & "')")
         Dim sFields As String = ""
         For Each drow As DataRow In myTable.Rows
@@ -1063,11 +1063,11 @@ Public Class sqLiteX
         dt.AcceptChanges()
         Return dt
     End Function
-    Public Function getFields(ByVal sTableName As String) As DataTable Implements IAccSqliteInterFace.IDbInterFace.getFields
+    Public Function getFields(ByVal sTableName As String) As DataTable
         Dim dTable As DataTable = GetDataTable("PRAGMA table_info('" & Replace(sTableName, "'", "''") & "')")
         Return dTable
     End Function
-    Public Function getIndexInfos(ByVal sTableName As String) As DataTable Implements IAccSqliteInterFace.IDbInterFace.getIndexInfos
+    Public Function getIndexInfos(ByVal sTableName As String) As DataTable
         Dim dTable As DataTable = GetDataTable("PRAGMA index_List('" & Replace(sTableName, "'", "''") & "')")
         Return dTable
     End Function
@@ -1212,8 +1212,9 @@ Public Class sqLiteX
             If Not ex.InnerException Is Nothing Then
                 WriteFile("【Inner】" & vbCrLf & ex.InnerException.Message)
             End If
-            ' The error is logged and the transaction rolled back without rethrowing.
+            ' The error is logged and the transaction rolled back without rethrowing; the call then returns False.
             If sqliteTran IsNot Nothing Then sqliteTran.Rollback()
+            Return False
         Finally
             CloseSmart(lClose)
             If sqliteCmd IsNot Nothing Then
@@ -1227,7 +1228,7 @@ Public Class sqLiteX
     ''' (Int32) and Name (String), this gives "Insert into T([Id],[Name])" and {False, True}.
     ''' ColType must have at least Columns.Count entries.
     ''' </summary>
-    Public Function Make_Insert(ByVal sTabName As String, ByVal dTab As DataTable, ByRef ColType() As Boolean) As String Implements IAccSqliteInterFace.IDbInterFace.Make_Insert
+    Public Function Make_Insert(ByVal sTabName As String, ByVal dTab As DataTable, ByRef ColType() As Boolean) As String
         Dim sT As String = ""
         Dim sFields As String = ""
         Dim ColCount As Short = dTab.Columns.Count - 1
@@ -1303,7 +1304,7 @@ Public Class sqLiteX
                 Return False
         End Select
     End Function
-    Public Sub WriteFile(ByVal sString As String, Optional ByVal sMode As String = "APP") Implements IAccSqliteInterFace.IDbInterFace.WriteFile
+    Public Sub WriteFile(ByVal sString As String, Optional ByVal sMode As String = "APP")
         Dim sFileName As String = ""
         Dim sTw As StreamWriter = Nothing
         Dim ex As Exception
@@ -1326,10 +1327,6 @@ Public Class sqLiteX
 
             sTw.WriteLine(sString)
         Catch ex
-            WriteFile(sFileName, "【WriteFile】" & vbCrLf & ex.Message)
-            If Not ex.InnerException Is Nothing Then
-                WriteFile(sFileName, "【Inner】" & vbCrLf & ex.InnerException.Message)
-            End If
 
         Finally
             If sTw IsNot Nothing Then

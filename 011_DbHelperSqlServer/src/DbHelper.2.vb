@@ -166,7 +166,7 @@ Partial Public Class DbHelper
     End Function
 #End Region
 
-    Public Property dbPassWord As String
+    Public Property dbPassWord As String Implements IDbInterFace.dbPassWord
         Get
             Return _password
         End Get
@@ -175,7 +175,7 @@ Partial Public Class DbHelper
         End Set
     End Property
 
-    Public Property dbUser As String
+    Public Property dbUser As String Implements IDbInterFace.dbUser
         Get
             Return _dbUser
         End Get
@@ -401,14 +401,14 @@ Partial Public Class DbHelper
             Throw New ApplicationException(ex.Message, ex)
         End Try
     End Sub
-    Public Function CheckTableExist(ByVal sTableName As String) As Boolean
+    Public Function CheckTableExist(ByVal sTableName As String) As Boolean Implements IDbInterFace.CheckTableExist
         '已由checkAndrun函数取代
 
         Return True
     End Function
 #Region "检查数据库是否存在调用"
 
-    Public Function CheckDbisExists() As Boolean
+    Public Function CheckDbisExists() As Boolean Implements IDbInterFace.CheckDbisExists
 
         Return True
     End Function

@@ -234,12 +234,12 @@ Partial Public Class DbHelper
 
     End Sub
 #End Region
-    Public Function CreateRunSqlTable() As DataTable
+    Public Function CreateRunSqlTable() As DataTable Implements IDbInterFace.CreateRunSqlTable
         Dim mTableRunSql As New DataTable
         mTableRunSql.Columns.Add("RunSql", GetType(String))
         Return mTableRunSql
     End Function
-    Public Function CreateCheckAndRunTable() As DataTable
+    Public Function CreateCheckAndRunTable() As DataTable Implements IDbInterFace.CreateCheckAndRunTable
         Dim mCheckRunTable As New DataTable
         mCheckRunTable.TableName = "CheckAndRunMore"
         mCheckRunTable.Columns.Add("SqlCheck", GetType(String))
@@ -249,7 +249,7 @@ Partial Public Class DbHelper
 
     End Function
 
-    Public Sub addCheckAndRunTable(ByVal dTab As DataTable, ByVal sCheckString As String, ByVal sInsertString As String, ByVal sUpdateString As String)
+    Public Sub addCheckAndRunTable(ByVal dTab As DataTable, ByVal sCheckString As String, ByVal sInsertString As String, ByVal sUpdateString As String) Implements IDbInterFace.addCheckAndRunTable
         Try
             Dim dRow As DataRow = dTab.NewRow
             dRow("sqlcheck") = sCheckString
@@ -262,7 +262,7 @@ Partial Public Class DbHelper
         End Try
     End Sub
 
-    Public Function CheckAndRunMore(ByVal dCheckRunTable As DataTable) As Boolean
+    Public Function CheckAndRunMore(ByVal dCheckRunTable As DataTable) As Boolean Implements IDbInterFace.CheckAndRunMore
 
         Dim mCmd As SqlCommand = Nothing
         Dim bHaveValue As Boolean
@@ -274,7 +274,7 @@ Partial Public Class DbHelper
         Sql_false = ""
         Dim iCount As Integer = 0
         Dim bUseMark As Boolean = False
-        mDb = New Mydb
+        mDb = New Mydb(Me.DatabaseFullPath)
         Try
             mDb.OpenDBConnection()
             mCmd = New SqlCommand
@@ -442,7 +442,7 @@ Partial Public Class DbHelper
             End If
         End Try
     End Function
-    Public Function RunSqlMore(ByVal dRunTable As DataTable) As Boolean
+    Public Function RunSqlMore(ByVal dRunTable As DataTable) As Boolean Implements IDbInterFace.RunSqlMore
         Dim mCommand As SqlCommand = Nothing
         Dim sSql As String = ""
         Dim mCon As New Mydb(Me.DatabaseFullPath)
@@ -473,7 +473,7 @@ Partial Public Class DbHelper
         End Try
     End Function
     Public Function checkAndRun(ByVal sSqlCheck As String, ByVal sSqlHaveRun As String, _
-                                ByVal sSqlNoHaveRun As String) As Boolean
+                                ByVal sSqlNoHaveRun As String) As Boolean Implements IDbInterFace.checkAndRun
         If isSqlOK(sSqlCheck) = False Then
             Throw New ApplicationException("有非法的指令语句请求执行!!")
         End If
@@ -1018,7 +1018,7 @@ Partial Public Class DbHelper
         Return True
     End Function
 
-    Public Function RunOneOne(ByVal sSql As String, Optional ByVal sMode As String = "V") As String
+    Public Function RunOneOne(ByVal sSql As String, Optional ByVal sMode As String = "V") As String Implements IDbInterFace.RunOneOne
         If isSqlOK(sSql) = False Then
             Throw New ApplicationException("有非法的指令语句请求执行!!")
         End If
@@ -1124,7 +1124,7 @@ Partial Public Class DbHelper
         End Try
 
     End Sub
-    Public Function RunSqlIud(ByVal sSql As String) As Boolean
+    Public Function RunSqlIud(ByVal sSql As String) As Boolean Implements IDbInterFace.RunSqlIud
 
         If isSqlOK(sSql) = False Then
             Throw New ApplicationException("有非法的指令语句请求执行!!")
@@ -1440,7 +1440,7 @@ Partial Public Class DbHelper
         End Try
 
     End Function
-    Public Function GetDataTable(ByVal sSql As String, Optional ByVal sSetTableName As String = "Table") As DataTable
+    Public Function GetDataTable(ByVal sSql As String, Optional ByVal sSetTableName As String = "Table") As DataTable Implements IDbInterFace.GetDataTable
         If isSqlOK(sSql) = False Then
             Throw New ApplicationException("有非法的指令语句请求执行!!")
         End If
@@ -1502,7 +1502,7 @@ Partial Public Class DbHelper
     End Function
 
 
-    Public Function GetNameGroup(ByVal dTab As DataTable, ByVal sField As String) As String
+    Public Function GetNameGroup(ByVal dTab As DataTable, ByVal sField As String) As String Implements IDbInterFace.GetNameGroup
         Dim mRow As DataRow
         Dim mLastName, mThisName, sRet As String
         sRet = ""
@@ -1520,12 +1520,12 @@ Partial Public Class DbHelper
         End If
         Return sRet
     End Function
-    Public Function getTables() As String
+    Public Function getTables() As String Implements IDbInterFace.getTables
         Return ""
 
     End Function
     '   得到一个数据集，在多标本报表使用
-    Public Function GetDataSet(ByVal sSql As String, ByVal sTableNames() As String) As DataSet
+    Public Function GetDataSet(ByVal sSql As String, ByVal sTableNames() As String) As DataSet Implements IDbInterFace.GetDataSet
         If isSqlOK(sSql) = False Then
             Throw New ApplicationException("有非法的指令语句请求执行!!")
         End If
@@ -1630,10 +1630,6 @@ Partial Public Class DbHelper
 
 
         Catch ex As Exception
-            WriteFile(sFilename, "【WriteFile】" & vbCrLf & ex.Message)
-            If Not ex.InnerException Is Nothing Then
-                WriteFile(sFilename, "【Inner】" & vbCrLf & ex.InnerException.Message)
-            End If
 
         Finally
             If Not strWriter Is Nothing Then

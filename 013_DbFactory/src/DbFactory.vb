@@ -30,6 +30,12 @@ Public Class DbFactory
         ''' 用sqlserver 实例化
         ''' </summary>
         Sqlserver = 2
+        ' Other names callers use: OleDB is Access; MicroSoft, MySqlType and DbSqlite are Sqlite
+        ' (the LIMIT syntax branches of 008, and 001's pick beside OleDB).
+        OleDB = 0
+        MicroSoft = 1
+        MySqlType = 1
+        DbSqlite = 1
     End Enum
     ''' <summary>
     ''' This default is only the field's starting value and does not create DBF by itself. DBF is
