@@ -4,7 +4,15 @@
 set -u
 cd "$(dirname "$0")"
 export MONO_IOMAP=all
+# the label-scale library stand-in is native (stubs/SMScaleAPI); 001 ships it beside TALVIREN.dll
+mkdir -p stubs/SMScaleAPI/bin && gcc -shared -fPIC -o stubs/SMScaleAPI/bin/libSMScaleAPI.so stubs/SMScaleAPI/SMScaleAPI.c -ldl || exit 1
 dotnet build Program.sln -nologo -v q -clp:ErrorsOnly || exit 1
+# the SQL Server stand-in (stubs/SqlServerStandIn) serves the SQL Server tests on 127.0.0.1:14330, fresh data each run
+sqldata=$(mktemp -d /tmp/sqlstandin.XXXXXX)
+mono stubs/SqlServerStandIn/bin/Debug/SqlServerStandIn.exe 14330 "$sqldata" >"$sqldata/standin.log" 2>&1 &
+sqlpid=$!
+trap 'kill $sqlpid 2>/dev/null; rm -rf "$sqldata"' EXIT
+for i in $(seq 50); do (exec 3<>/dev/tcp/127.0.0.1/14330) 2>/dev/null && break; sleep 0.2; done
 runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe)
 out=tests/bin/Debug
 mono "$runner" "$out/Tests.dll" -noshadow -xml "$out/results.xml"

@@ -404,7 +404,7 @@ Partial Public Class AccWcfData
     Public Sub CloseClient()
         If Not myCodsClient Is Nothing Then
             Try
-                myCodsClient.Close()
+                myCodsClient.Abort() ' a graceful Close() of a duplex net.tcp client waits out its CloseTimeout on Mono
             Catch ex As Exception
 
             End Try

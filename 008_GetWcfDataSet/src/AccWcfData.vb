@@ -14,63 +14,14 @@ Partial Public Class AccWcfData
 
     Public Event ServerSay As ServerSayEventHandler
     Public ShowDxx As d_ShowXX
-    Public P_lag As String
 
 #Region "系统属性定义"
-    Private _UpdatePath As String
-    Private _Path As String
-    Private sXsFile As String
-    Private sXsDbName As String
-    Private sDataFile As String
-    Private sDbName As String
-    Private sBackDbName As String
-    Private ServerMode As String
-    Private ServerNy As String
-    Private ServerTime As String
-    Private dIpTable As DataTable
-    Private NowTask As TaskClass
-    Private nSleep As Int16
-    Private NextTask As TaskClass
-    Private _WcfSetupFile As String
-    Private _LogFile As String
     Private Declare Function InternetCheckConnection Lib "wininet.dll" _
     Alias "InternetCheckConnectionA" (ByVal lpszUrl As String, _
     ByVal dwFlags As Integer, ByVal dwReserved As Integer) As Integer
 
-    Private isError As Boolean
-    Private Wcfid As String
-    Private dbType As String
-    Private WcfName As String
-    Private En As String
-    Private Bz As String
-    Private No1 As String
-    Private SKJ As String
-    Private RemoteServer As String
-    Private WcfPort As String
-    Private ServerIp As String
-    Private EndIp As String
-    Private WcfInstance As String
-    Private WcfMode As String
-    Private P_MarketId As String
-    Private GateWay As String
-    Private sLogPath As String
-    Private _GetServerFromInternet As String
-    Private sDownLoadPath As String
-    Private sDataPath As String
-    Private VipReceiveTimeout As Int32
-    Private VipSendTimeout As Int32
-    Private VipOpenTimeout As Int32
-    Private VipCloseTimeout As Int32
-    Private VipOperationTimeout As Int32
 
-    Private CodsReceiveTimeout As Int32
-    Private CodsSendTimeout As Int32
-    Private CodsOpenTimeout As Int32
-    Private CodsCloseTimeout As Int32
-    Private CodsOperationTimeout As Int32
-    Private myCodsClient As WcfProxy.Service1Client
     Dim context As InstanceContext
-    Dim MeCallBack As CallBack
     Private disposedValue As Boolean
 #End Region
 
