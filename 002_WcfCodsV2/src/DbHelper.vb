@@ -608,7 +608,7 @@ Public Class DbHelper
     Public Function RunOneOneS(ByVal sSql As String, Optional ByVal sMode As String = "V") As String
         Dim dCommand As SqlCommand : dCommand = Nothing
         Dim Mydb As Mydb = New Mydb
-        Dim sPV As Object : Dim sPam As String = "" : Dim i As Int16
+        Dim sPV As Object : Dim sPam As Object = "" : Dim i As Int16
         Dim sRet As String = ""
         Try
             Mydb.OpenDBConnection()

@@ -1799,7 +1799,7 @@ Public Class GetDataParaInfo
     Public Function GetStruAndIndex(ByVal sStru_Or_Index As String) As DataSet
         GetAllTables()
         If UCase(WcfMode) = "LANEND" Then
-            Return Acctools.GetTableStrusAndIndexs(AllTableNames, sStru_Or_Index)
+            Return New DbHelper().GetTableStrusAndIndexs(AllTableNames, sStru_Or_Index)
         Else
             Return GetTableStru_Index_FromAccess(AllTableNames)
         End If

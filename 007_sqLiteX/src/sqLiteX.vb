@@ -1086,8 +1086,9 @@ Public Class sqLiteX
             End If
         Next
         ' All ALTER statements are sent as one ";"-joined text, which relies on System.Data.SQLite
-        ' executing every statement in a command text.
-        RunSqlIud(sResult)
+        ' executing every statement in a command text. With no column missing there is nothing to send
+        ' (System.Data.SQLite 2.0.4 throws on an empty command text).
+        If sResult <> "" Then RunSqlIud(sResult)
     End Sub
     Private Sub CreateTableFromDataTable(ByVal sStructureTable As DataTable, ByVal sTableName As String)
         Dim aNewRows() As DataRow = Nothing

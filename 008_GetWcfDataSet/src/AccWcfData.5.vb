@@ -404,6 +404,9 @@ Partial Public Class AccWcfData
     Public Sub CloseClient()
         If Not myCodsClient Is Nothing Then
             Try
+                ' Mono's net.tcp channel factory leaves its own TransactionScope on the thread that opened it and
+                ' completes it on Close, after which every Transaction.Current there throws: drop it first
+                System.Transactions.Transaction.Current = Nothing
                 myCodsClient.Abort() ' a graceful Close() of a duplex net.tcp client waits out its CloseTimeout on Mono
             Catch ex As Exception
 

@@ -124,7 +124,7 @@ Public Class TaskClass
     ''' 服务端任务
     ''' </summary>
     ''' <remarks></remarks>
-    Private TsSetupFIle As String = System.AppDomain.CurrentDomain.SetupInformation.ApplicationBase + "Setup\TS.Ini"
+    Private TsSetupFIle As String = System.AppDomain.CurrentDomain.SetupInformation.ApplicationBase + "Setup\Ts.Ini"
     Private StruSetupFIle As String = System.AppDomain.CurrentDomain.SetupInformation.ApplicationBase + "Setup\StruSetup.Ini" '结构版本
     Private ParaSetupFIle As String = System.AppDomain.CurrentDomain.SetupInformation.ApplicationBase + "Setup\ParaSetup.Ini" '参数版本
     Private _WcfSetupFile As String = ""

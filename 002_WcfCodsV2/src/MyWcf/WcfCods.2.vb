@@ -260,7 +260,6 @@ Partial Public Class WcfCods
     Private Function IsInsideAppBase(ByVal sPath As String) As Boolean
         Try
             Dim sBase As String = Path.GetFullPath(AppDomain.CurrentDomain.SetupInformation.ApplicationBase)
-            If Not sBase.EndsWith(Path.DirectorySeparatorChar.ToString()) Then sBase += Path.DirectorySeparatorChar.ToString()
             Dim sFull As String = Path.GetFullPath(sPath)
             Return sFull.StartsWith(sBase, StringComparison.OrdinalIgnoreCase)
         Catch ex As Exception
@@ -507,7 +506,7 @@ Partial Public Class WcfCods
         sWhere = ReplaceExp(sWhere, "<@ChgPart>", tmpChgWhere)
         Return sWhere
     End Function
-    Private Function ReplaceExp(ByVal srcstr, ByVal patrn, ByVal replStr) As String
+    Private Function ReplaceExp(ByVal srcstr As String, ByVal patrn As String, ByVal replStr As String) As String
         Dim regEx As New Regex("", RegexOptions.IgnoreCase)
         ReplaceExp = regEx.Replace(srcstr, patrn, replStr, RegexOptions.IgnoreCase)
     End Function

@@ -10,9 +10,6 @@ Imports Newtonsoft.Json
 Imports Microsoft.VisualBasic
 Imports System.Math
 
-Imports WcfClientClass.IService1
-Imports WcfClientClass.IService1.TransServerInfo
-Imports WcfClientClass.IService1.transServerBack
 
 Imports System.ServiceModel.Web
 
@@ -21,11 +18,11 @@ Imports System.Data.SqlClient.SqlConnection
 #End Region
 Namespace MyWcf
     Partial Public Class WcfCods
-        Inherits WcfClientClass.IService1
+        Implements WcfClientClass.IService1
         Implements IDisposable
 
 #Region "会员充值服务"
-        Public Function VipFillV2(sMode As String, sNy As String, sNo1 As String, sSkj As String, sSky As String, sId As String, sPassword As String, nJe As Decimal, sInfo As String, sGateWay As String) As String
+        Public Function VipFillV2(sMode As String, sNy As String, sNo1 As String, sSkj As String, sSky As String, sId As String, sPassword As String, nJe As Decimal, sInfo As String, sGateWay As String) As String Implements WcfClientClass.IService1.VipFillV2
             Dim sql As String = ""
             Dim nYe As Decimal = 0, nOldJe As Decimal = 0
             If UCase(sGateWay) = "LANEND" Then

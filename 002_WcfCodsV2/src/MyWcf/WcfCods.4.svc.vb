@@ -1,5 +1,4 @@
 Imports System.ServiceModel
-Imports WcfClientClass.IService1
 Imports System.ServiceModel.Activation
 Imports Newtonsoft
 Imports ZipDbClass.ZipDb
@@ -322,7 +321,7 @@ Partial Public Class WcfCods
                 sMc = "NO"
             End If
 
-            Select Case sMode
+            Select Case UCase(sMode)
                 Case UCase("JE")
                     If CheckInList(sMda, sSc) = True Then
                         Return "OK"
@@ -357,7 +356,7 @@ Partial Public Class WcfCods
                 End If
                 dTa.Dispose()
             End If
-            Select Case sMode
+            Select Case UCase(sMode)
                 Case UCase("JE")
                     If sje <> "Y" Then
                         Return "服务器拒绝【负数充值】"
@@ -381,7 +380,7 @@ Partial Public Class WcfCods
             Dim cDateSt As String = Format(Date.Now, "yyyy-MM-dd HH:mm:ss")
             Dim cDateEd As Date = Date.Now '结束时间
             Dim ERDes As String = ""
-            Select Case sMode
+            Select Case UCase(sMode)
                 Case UCase("JE")
                     cDateEd = Date.Now.AddHours(0 - nMinusTime)
                     If nMinusTime > 0 Then

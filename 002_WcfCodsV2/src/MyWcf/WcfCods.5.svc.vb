@@ -290,7 +290,7 @@ Namespace MyWcf
 
                 Select Case UCase(sMode)
                     Case "领用", "计次", "套餐"
-                        sId = dRow("vipid")
+                        sId = dRow("pid") + "," + dRow("vipid")
 
                         If lstPiaoList.IndexOf(sId) = -1 Then
                             lstPiaoList.Add(sId)
@@ -302,7 +302,7 @@ Namespace MyWcf
 
             Next
             For Each sp As String In lstPiaoList
-                sSql = String.Format(sDeletePiao, sp)
+                sSql = String.Format(sDeletePiao, sp.Split(",")(0), sp.Split(",")(1))
 
             Next
 
@@ -559,12 +559,12 @@ Namespace MyWcf
             Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As Type
                 Dim sAsm As String = New System.Reflection.AssemblyName(assemblyName).Name
                 If sAsm = "System.Data" Then
-                    If typeName = "System.Data.DataTable" OrElse typeName = "System.Data.SerializationFormat" OrElse typeName = "System.Data.PropertyCollection" OrElse typeName.StartsWith("System.Data.SqlTypes.") Then
+                    If typeName = "System.Data.DataTable" OrElse typeName = "System.Data.SerializationFormat" OrElse typeName = "System.Data.PropertyCollection" OrElse typeName = "System.Data.MappingType" OrElse typeName = "System.Data.DataSetDateTime" OrElse typeName.StartsWith("System.Data.SqlTypes.") Then
                         Return Type.GetType(typeName & ", " & assemblyName, True)
                     End If
                 ElseIf sAsm = "mscorlib" Then
                     Select Case typeName
-                        Case "System.DBNull", "System.Version", "System.Guid", "System.TimeSpan", "System.DateTimeOffset", "System.Collections.ArrayList", "System.Collections.Hashtable", "System.Collections.BitArray"
+                        Case "System.DBNull", "System.UnitySerializationHolder", "System.Version", "System.Guid", "System.TimeSpan", "System.DateTimeOffset", "System.Collections.ArrayList", "System.Collections.Hashtable", "System.Collections.BitArray"
                             Return Type.GetType(typeName & ", " & assemblyName, True)
                     End Select
                 End If

@@ -18,7 +18,7 @@ Partial Public Class WcfCods
     ''' <summary>
     ''' 撤销活动功能
     ''' </summary>
-    Public Function Ad_Canc_Use(ByVal sInfo As String) As Byte() Implements IService1.Ad_Canc_Use
+    Public Function Ad_Canc_Use(ByVal sInfo As String) As Byte()
         Dim myDB As Mydb
         Dim sret As String = "ERR:系统错误"
         Dim skj, md As String, skj_ny As String = ""
@@ -101,7 +101,7 @@ Partial Public Class WcfCods
         End Try
     End Function
 
-    Public Function Ad_Get_Info(ByVal sInfo As String) As Byte() Implements IService1.Ad_Get_Info
+    Public Function Ad_Get_Info(ByVal sInfo As String) As Byte()
         Dim myDB As Mydb
         Dim sret As String = "ERR:系统错误"
         Dim skj, md As String, skj_ny As String = ""
@@ -198,7 +198,7 @@ Partial Public Class WcfCods
     ''' <summary>
     ''' 卡购激活
     ''' </summary>
-    Public Function active_Kar_GO(ByVal sInfo As String) As Byte() Implements IService1.active_Kar_GO
+    Public Function active_Kar_GO(ByVal sInfo As String) As Byte()
         Dim sRet As String
         Dim sInfoClass, terminalId As String
         Dim da_kgf As DataTable

@@ -30,7 +30,7 @@ Namespace MyWcf
         End Sub
 
         '返回DataTable
-        Public Function GetDataTable(ByVal sSql As String) As System.Data.DataTable Implements WcfClientClass.IService1.GetDataTable
+        Public Function GetDataTable(ByVal sSql As String) As System.Data.DataTable
             Dim myDb As New DbHelper
             Try
                 Return myDb.GetDataTable(sSql)
@@ -42,7 +42,7 @@ Namespace MyWcf
         End Function
 
         '返回DataSet
-        Public Function GetDataSet(ByVal sSql As String, ByVal sTableNames As String()) As System.Data.DataSet Implements WcfClientClass.IService1.GetDataSet
+        Public Function GetDataSet(ByVal sSql As String, ByVal sTableNames As String()) As System.Data.DataSet
             Dim myDb As New DbHelper
             Try
                 Return myDb.GetDataSet(sSql, sTableNames)
@@ -56,7 +56,7 @@ Namespace MyWcf
         End Function
 
         '执行SQL语句
-        Public Sub RunSqlIud(ByVal sSql As String) Implements WcfClientClass.IService1.RunSqlIud
+        Public Sub RunSqlIud(ByVal sSql As String)
             Dim myDb As New DbHelper
             Try
                 myDb.RunSqlIud(sSql)
@@ -68,7 +68,7 @@ Namespace MyWcf
         End Sub
 
         '执行SQL语句到一行一列
-        Public Function RunOneOneValue(ByVal sSql As String, Optional ByVal sMode As String = "V") As String Implements WcfClientClass.IService1.RunOneOneValue
+        Public Function RunOneOneValue(ByVal sSql As String, Optional ByVal sMode As String = "V") As String
             Dim myDb As New DbHelper
             Try
                 Return myDb.RunOneOne(sSql, sMode)
@@ -81,7 +81,7 @@ Namespace MyWcf
         End Function
 
         '执行SQL语句返回1行多列
-        Public Function RunOneMoreValue(ByVal sSql As String, Optional ByVal sMode As String = "V") As String Implements WcfClientClass.IService1.RunOneMoreValue
+        Public Function RunOneMoreValue(ByVal sSql As String, Optional ByVal sMode As String = "V") As String
             Dim myDb As New DbHelper
             Try
                 Return myDb.RunOneOneS(sSql, sMode)
@@ -95,7 +95,7 @@ Namespace MyWcf
         End Function
 
         '查询SQL不存在则执行记录;SQL执行出现异常则返回"N"，否则执行是否存在的SQL语句。
-        Public Function CheckAndRun_Wcf(ByVal sSqlCheck As String, ByVal sSqlHaveRun As String, ByVal sSqlNoHaveRun As String) As Boolean Implements WcfClientClass.IService1.CheckAndRun_Wcf
+        Public Function CheckAndRun_Wcf(ByVal sSqlCheck As String, ByVal sSqlHaveRun As String, ByVal sSqlNoHaveRun As String) As Boolean
             Dim myDb As New DbHelper
             Try
                 Return myDb.CheckAndRun(sSqlCheck, sSqlHaveRun, sSqlNoHaveRun)
@@ -108,7 +108,7 @@ Namespace MyWcf
         End Function
 
         '查询数据表SQL不存在则执行记录;数据表SQL执行出现异常则返回"N"，否则执行数据表是否存在的SQL语句。
-        Public Function CheckAndRunMore_Wcf(ByVal dTableBytes As Byte()) As Boolean Implements WcfClientClass.IService1.CheckAndRunMore_Wcf
+        Public Function CheckAndRunMore_Wcf(ByVal dTableBytes As Byte()) As Boolean
             Dim dTable As System.Data.DataTable = GetDataTableByBytes(dTableBytes)
             Dim myDb As New DbHelper
             Try
@@ -122,7 +122,7 @@ Namespace MyWcf
         End Function
 
         '顺序的执行数据表里的所有SQL，只要当中有一个失败则返回False.说明:数据表必须存在字段Sql
-        Public Function RunSqlMore_Wcf(ByVal dTableBytes As Byte()) As Boolean Implements WcfClientClass.IService1.RunSqlMore_Wcf
+        Public Function RunSqlMore_Wcf(ByVal dTableBytes As Byte()) As Boolean
             Dim dTable As System.Data.DataTable = GetDataTableByBytes(dTableBytes)
             Dim myDb As New DbHelper
             Try
@@ -157,7 +157,7 @@ Namespace MyWcf
                 '获取sno或者skj或者sky或者tmno等于sValue对应的sno
                 Dim sSpno As String
                 sSpno = GetMySpnoPos(iWs, sIfBc, sValue, sBz, sNo1, myDb.Connection)
-                If sSpno = "" Then System.Text.Encoding.Default.GetBytes("N")
+                If sSpno = "" Then Return System.Text.Encoding.Default.GetBytes("N")
 
                 Dim sSqlC As String = "SELECT top 1 spno,longmc,bz,spgg,dw,jhj,lsj,dssl,mrcs,flno,flno2,gz FROM {0} {1}"
                 sSql = sSqlC

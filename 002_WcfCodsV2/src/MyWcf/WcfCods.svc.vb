@@ -10,7 +10,6 @@ Imports Ini22.MidaviaIniClass
 Imports Midavia.UU
 Imports WcfClientClass
 Imports WcfCodsV2.MyWcf
-Imports WcfClientClass.IService1
 Imports WcfClientClassV2
 Imports VIP.Vip
 Imports Ini
@@ -22,6 +21,7 @@ Namespace MyWcf
   Public Sub Join(ByVal MeInfo As ClientInfoBase) Implements IService1.Join
    Try
     Dim myCallback As WcfClientClass.IServiceCallBack = OperationContext.Current.GetCallbackChannel(Of WcfClientClass.IServiceCallBack)()
+    Clients.AddClient(MeInfo, myCallback, OperationContext.Current.Channel)
     Dim mps As MessageProperties = OperationContext.Current.IncomingMessageProperties
     Dim rmep As RemoteEndpointMessageProperty
 
@@ -39,8 +39,10 @@ Namespace MyWcf
    End Try
   End Sub
   Public Sub FishLeave(ByVal sId As String) Implements IService1.FishLeave
+   Clients.RemoveClient(sId)
   End Sub
   Public Sub CodsLeave(ByVal sId As String) Implements IService1.CodsLeave
+   Clients.RemoveClient(sId)
   End Sub
   Function test() As String Implements IService1.test
 
@@ -50,11 +52,13 @@ Namespace MyWcf
 
   Public Sub ClientItemAdded()
   End Sub
-  Public Function GetAllUser() As System.Collections.Generic.List(Of WcfClientClass.ClientInfoBase)
-   Return Nothing
+  Public Function GetAllUser() As System.Collections.Generic.List(Of WcfClientClass.ClientInfoBase) Implements IService1.GetAllUser
+   Return Clients.Items
   End Function
 
-  Public Sub ImAlive(ByVal sId As String)
+  Public Sub ImAlive(ByVal sId As String) Implements IService1.ImAlive
+   Dim oMe As ClientInfoBase = Clients.GetInfoByUserId(sId)
+   If oMe IsNot Nothing Then oMe.PrevTime = oMe.LastTime : oMe.LastTime = Date.Now
   End Sub
 
 
@@ -80,7 +84,7 @@ Namespace MyWcf
 #Region "Sql代码!!!"
 
 
-  Public Function GetDsetBytes() As Byte()
+  Public Function GetDsetBytes() As Byte() Implements IService1.GetDsetBytes
 
    Return Nothing
 
@@ -89,7 +93,7 @@ Namespace MyWcf
   ''' <summary>
   ''' GetDset
   ''' </summary>
-  Public Function GetDset() As DataSet
+  Public Function GetDset() As DataSet Implements IService1.GetDset
 
    Return Nothing
 
@@ -111,7 +115,7 @@ Namespace MyWcf
      WriteFile("写升级信息!!" & sMode, "APP")
      Exit Sub
     End If
-    MidaviaStrIoClass.GetS.WIni(sLocalFile, "Update", sNo1 & "_" & sSkj, sMessage & "(" & sTime & ")")
+    MicrocodeShared.MicrocodeStrIoClass.GetS.WIni(sLocalFile, "Update", sNo1 & "_" & sSkj, sMessage & "(" & sTime & ")")
    Catch ex As Exception
     WriteFile("写升级信息!!" & ex.Message, "APP")
    End Try
@@ -170,28 +174,28 @@ Namespace MyWcf
    If My.Computer.FileSystem.FileExists(sUpdatePath & "\AutoRun\AutoRun.Rar") = False Then
     sRet = "" '有ver但是没有rar,不更新
    End If
-   sList = MidaviaStrIoClass.GetS.RIni(sUpdatePath & "\AutoRun\Setup.Ini", "SC", "SC", "")
+   sList = MicrocodeShared.MicrocodeStrIoClass.GetS.RIni(sUpdatePath & "\AutoRun\Setup.Ini", "SC", "SC", "")
    sAllVer = "AUTORUN:" & sRet & ":" & sList & ";"
 
    sRet = CheckisNewVer(sUpdatePath & "\SeaPos\Setup.Ini", sNo1)
    If My.Computer.FileSystem.FileExists(sUpdatePath & "\SeaPos\SeaPos.Rar") = False Then
     sRet = "" '有ver但是没有rar,不更新
    End If
-   sList = MidaviaStrIoClass.GetS.RIni(sUpdatePath & "\SeaPos\Setup.Ini", "SC", "SC", "")
+   sList = MicrocodeShared.MicrocodeStrIoClass.GetS.RIni(sUpdatePath & "\SeaPos\Setup.Ini", "SC", "SC", "")
    sAllVer = sAllVer & "SEAPOS:" & sRet & ":" & sList & ";"
 
    sRet = CheckisNewVer(sUpdatePath & "\CODS\Setup.Ini", sNo1)
    If My.Computer.FileSystem.FileExists(sUpdatePath & "\Cods\Cods.Rar") = False Then
     sRet = "" '有ver但是没有rar,不更新
    End If
-   sList = MidaviaStrIoClass.GetS.RIni(sUpdatePath & "\CODS\Setup.Ini", "SC", "SC", "")
+   sList = MicrocodeShared.MicrocodeStrIoClass.GetS.RIni(sUpdatePath & "\CODS\Setup.Ini", "SC", "SC", "")
    sAllVer = sAllVer & "CODS:" & sRet & ":" & sList & ";"
 
    sRet = CheckisNewVer(sUpdatePath & "\LANEND\Setup.Ini", sNo1)
    If My.Computer.FileSystem.FileExists(sUpdatePath & "\LANEND\LANEND.Rar") = False Then
     sRet = "" '有ver但是没有rar,不更新
    End If
-   sList = MidaviaStrIoClass.GetS.RIni(sUpdatePath & "\LANEND\Setup.Ini", "SC", "SC", "")
+   sList = MicrocodeShared.MicrocodeStrIoClass.GetS.RIni(sUpdatePath & "\LANEND\Setup.Ini", "SC", "SC", "")
    sAllVer = sAllVer & "LANEND:" & sRet & ":" & sList
    Return System.Text.Encoding.Default.GetBytes(sAllVer)
 
@@ -203,13 +207,13 @@ Namespace MyWcf
   Private Function CheckisNewVer(ByVal sVerSetupFile As String, ByVal sNo1 As String) As String
    Dim sSc, sVer As String
 
-   sSc = MidaviaStrIoClass.GetS.RIni(sVerSetupFile, "SC", "SC", "")
+   sSc = MicrocodeShared.MicrocodeStrIoClass.GetS.RIni(sVerSetupFile, "SC", "SC", "")
    If sSc = "" Then
     Return ""
    End If
 
    If CheckInList(sSc, sNo1) Then
-    sVer = MidaviaStrIoClass.GetS.RIni(sVerSetupFile, "Ver", "Ver", "")
+    sVer = MicrocodeShared.MicrocodeStrIoClass.GetS.RIni(sVerSetupFile, "Ver", "Ver", "")
     Return sVer
    End If
    Return ""
@@ -287,7 +291,6 @@ Namespace MyWcf
      Me.RunSql(sb, db.Connection)
      Return "OK"
     Catch ex As Exception
-     Me.RunSql("ROLLBACK", db.Connection)
      db.CloseDBConnection()
      Me.WriteFile("【VipSubJhDh】" & vbCrLf & ex.Message, "APP")
      Return ex.Message

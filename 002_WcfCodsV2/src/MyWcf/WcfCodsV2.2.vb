@@ -41,7 +41,7 @@ Namespace MyWcf
             Dim sCardSql As String = "select top 1 * from card "
             Dim sWhere As String = ""
             Dim sZf As String
-            Select Case sSeekMode
+            Select Case UCase(sSeekMode)
                 Case UCase("VIP")
                     sWhere = " Where id='" & Replace(sSeekId, "'", "''") & "'"
                 Case UCase("TEL")

@@ -114,7 +114,7 @@ Namespace MyWcf
 
             ' Only used when sGateWay equals "LANEND" in any letter case. Nothing is returned if
             ' it could not be built.
-            Dim LanEndControl As WcfClientClass.GetDataParaInfo = MakeSendParaInfo("LanEnd", "VIP," & sScanMode, "VIPCARD", sNo1, sSkj, "ONECARD", "", "", "", "", sGateWay)
+            Dim LanEndControl As GetDataParaInfo = MakeSendParaInfo("LanEnd", "VIP," & sScanMode, "VIPCARD", sNo1, sSkj, "ONECARD", "", "", "", "", sGateWay)
             '如果是分布式服务器 ，请求转发
             WriteFile("创建本地:OSendPara :" & sGateWay, "APP")
             If UCase(sGateWay) = "LANEND" Then
@@ -318,7 +318,7 @@ Namespace MyWcf
             WriteFile("[服务端进行Q模式会员查询]", "APP")
 
 
-            Dim LanEndControl As WcfClientClass.GetDataParaInfo = MakeSendParaInfo("LanEnd", "VIP," & sScanMode, "VIPCARD", sNo1, sSkj, "ONECARD", "", "", "", "", sGateWay)
+            Dim LanEndControl As GetDataParaInfo = MakeSendParaInfo("LanEnd", "VIP," & sScanMode, "VIPCARD", sNo1, sSkj, "ONECARD", "", "", "", "", sGateWay)
             WriteFile("创建本地:OSendPara :" & sGateWay, "APP")
             If UCase(sGateWay) = "LANEND" Then
                 If LanEndControl Is Nothing Then

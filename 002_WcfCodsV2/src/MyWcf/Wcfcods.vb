@@ -21,12 +21,13 @@ Namespace MyWcf
 
     <Guid("D48C8D48-23E0-4CFC-B740-812CC74A986F"), ServiceBehavior(ConcurrencyMode:=ConcurrencyMode.Multiple, InstanceContextMode:=InstanceContextMode.PerCall), ServiceThrottling(1000, 1000, 1000)> Partial Public Class WcfCods
         Implements WcfClientClass.IService1, IDisposable
-        Dim LongWcf As GetWcfDataSet.AccWcfData
+        Shared LongWcf As GetWcfDataSet.AccWcfData
+        Shared Clients As New WcfClientClass.ClientInfo
         Private _Mode As String = ""
 
         Public Function GetDataAccessVer(sGetMode As String, sWcfInfo As String, sBz As String, sSc As String,
                                          sSkj As String, sMode As String, sLastNy As String, sLastTime As String, sParaVer As String,
-                                         sStructureVer As String, sGateway As String) As Byte()
+                                         sStructureVer As String, sGateway As String) As Byte() Implements WcfClientClass.IService1.GetDataAccessVer
             Kill_Dog_Reg()
             Dim bReturnDataSet() As Byte = Nothing
             Dim dSet As New DataSet
@@ -266,7 +267,7 @@ Namespace MyWcf
 
             End Try
         End Sub
-        Public Function AcceptXs(dZipSet() As Byte, sWcfInfo As String, sBz As String, sSc As String, sSkj As String, sGateway As String) As Byte()
+        Public Function AcceptXs(dZipSet() As Byte, sWcfInfo As String, sBz As String, sSc As String, sSkj As String, sGateway As String) As Byte() Implements WcfClientClass.IService1.AcceptXs
             Kill_Dog_Reg()
             If dZipSet Is Nothing Then
                 WriteFile("[AcceptXs 传上来的销售数据集合是Nothing]", "APP")
@@ -446,7 +447,7 @@ Namespace MyWcf
 
         End Function
 
-        Public Function CreateLongWcfConnection(sGateWay As String) As String
+        Public Function CreateLongWcfConnection(sGateWay As String) As String Implements WcfClientClass.IService1.CreateLongWcfConnection
             Dim sFIle As String = System.AppDomain.CurrentDomain.SetupInformation.ApplicationBase & "\Setup.Ini"
             If LongWcf Is Nothing = False Then
                 LongWcf.CloseClient()
@@ -460,7 +461,7 @@ Namespace MyWcf
             End If
             Return "Y"
         End Function
-        Public Sub KillLongWcfConnection(sGateWay As String)
+        Public Sub KillLongWcfConnection(sGateWay As String) Implements WcfClientClass.IService1.KillLongWcfConnection
             If LongWcf Is Nothing Then Exit Sub
 
             If sGateWay = "LANEND" Then LongWcf.KillLongWcfConnection()
@@ -468,7 +469,7 @@ Namespace MyWcf
             LongWcf = Nothing
 
         End Sub
-        Public Function GetDataTableByBytes(sGateWay As String, sSql As String) As Byte()
+        Public Function GetDataTableByBytes(sGateWay As String, sSql As String) As Byte() Implements WcfClientClass.IService1.GetDataTableByBytes
             Dim sReturnBytes() As Byte = Nothing
 
             Dim oSendPara As GetDataParaInfo = MakeSendParaInfo("LanEnd", "ZipDataTable,Command", "", "", "", "", "", "", "", "", "")
@@ -481,7 +482,7 @@ Namespace MyWcf
             Return GetZipDataTable(sSql)
 
         End Function
-        Public Function GetDataSetByBytes(sGateWay As String, sSql As String, sTablenames() As String) As Byte()
+        Public Function GetDataSetByBytes(sGateWay As String, sSql As String, sTablenames() As String) As Byte() Implements WcfClientClass.IService1.GetDataSetByBytes
 
             Dim sReturnBytes() As Byte = Nothing
             Dim oSendPara As GetDataParaInfo = MakeSendParaInfo("LanEnd", "ZipDataSet,Command", "", "", "", "", "", "", "", "", "")
@@ -494,7 +495,7 @@ Namespace MyWcf
             Return GetZipDataSet(sSql, sTablenames)
 
         End Function
-        Public Sub RunSql(sGateWay As String, sSql As String)
+        Public Sub RunSql(sGateWay As String, sSql As String) Implements WcfClientClass.IService1.RunSql
             Dim sReturnBytes() As Byte = Nothing
             Dim oSendPara As GetDataParaInfo = MakeSendParaInfo("LanEnd", "RunSql,Command", "", "", "", "", "", "", "", "", "")
             If UCase(sGateWay) = "LANEND" Then
@@ -508,44 +509,44 @@ Namespace MyWcf
             End If
 
         End Sub
-        Public Function RunOneOne(sGateWay As String, sSql As String, sMode As String) As String
+        Public Function RunOneOne(sGateWay As String, sSql As String, sMode As String) As String Implements WcfClientClass.IService1.RunOneOne
             If sGateWay = "LANEND" Then
                 Return LongWcf.RunOneOne(sSql, sMode)
             End If
             Return RunOneOneValue(sSql, sMode)
         End Function
-        Public Function RunOneOneS(sGateWay As String, sSql As String, sMode As String) As String
+        Public Function RunOneOneS(sGateWay As String, sSql As String, sMode As String) As String Implements WcfClientClass.IService1.RunOneOneS
             If sGateWay = "LANEND" Then
                 Return LongWcf.RunOneOneS(sSql, sMode)
             End If
             Return RunOneMoreValue(sSql, sMode)
         End Function
-        Public Function CheckAndRun(sGateWay As String, sSqlCheck As String, sSqlHaveRun As String, sSqlNoHaveRun As String) As Boolean
+        Public Function CheckAndRun(sGateWay As String, sSqlCheck As String, sSqlHaveRun As String, sSqlNoHaveRun As String) As Boolean Implements WcfClientClass.IService1.CheckAndRun
             If sGateWay = "LANEND" Then
                 Return LongWcf.CheckAndRun(sSqlCheck, sSqlHaveRun, sSqlNoHaveRun)
             End If
             Return CheckAndRun_Wcf(sSqlCheck, sSqlHaveRun, sSqlNoHaveRun)
         End Function
-        Public Function CheckAndRunMore(sGateWay As String, dTableBytes() As Byte) As Boolean
+        Public Function CheckAndRunMore(sGateWay As String, dTableBytes() As Byte) As Boolean Implements WcfClientClass.IService1.CheckAndRunMore
             If sGateWay = "LANEND" Then
                 Return LongWcf.CheckAndRunMore(dTableBytes)
             End If
             Return CheckAndRunMore_Wcf(dTableBytes)
         End Function
-        Public Function RunSqlMore(sGateway As String, dTableBytes() As Byte) As Boolean
+        Public Function RunSqlMore(sGateway As String, dTableBytes() As Byte) As Boolean Implements WcfClientClass.IService1.RunSqlMore
             If sGateway = "LANEND" Then
                 Return LongWcf.RunSqlMore(dTableBytes)
             End If
             Return RunSqlMore_Wcf(dTableBytes)
         End Function
         Public Function GetPdInstSpxx(sGateway As String, iWs As Short, sIfBc As String, sValue As String, sNy As String,
-                                      sBz As String, sNo1 As String, sSkj As String, sSky As String, nPdsl As Decimal) As Byte()
+                                      sBz As String, sNo1 As String, sSkj As String, sSky As String, nPdsl As Decimal) As Byte() Implements WcfClientClass.IService1.GetPdInstSpxx
             If sGateway = "LANEND" Then
                 Return LongWcf.GetPdInstSpxx(iWs, sIfBc, sValue, sNy, sBz, sNo1, sSkj, sSky, nPdsl)
             End If
             Return GetPdInstSpxx_Wcf(iWs, sIfBc, sValue, sNy, sBz, sNo1, sSkj, sSky, nPdsl)
         End Function
-        Public Function getServerDateTime(sMode As String, sNo1 As String, sSKJ As String, sInfoa As String, sGateWay As String) As String
+        Public Function getServerDateTime(sMode As String, sNo1 As String, sSKJ As String, sInfoa As String, sGateWay As String) As String Implements WcfClientClass.IService1.getServerDateTime
             Dim sTime As String = Format(DateTime.Now, "yyyy-MM-dd") & ","
             sTime = sTime & Format(DateTime.Now, "HH:mm:ss")
             Return sTime
@@ -560,12 +561,13 @@ Namespace MyWcf
         End Property
 
         Public Sub SendMessage(sId As String, smessage As String) Implements WcfClientClass.IService1.SendMessage
-
+            Clients.SendToListUser(sId, smessage, "POS")
         End Sub
         Public Sub SendToCods(sId As String, smessage As String) Implements WcfClientClass.IService1.SendToCods
-
+            Clients.SendToAllUser(sId, smessage, "WCF")
         End Sub
         Public Sub WcfToWcf(sId As String, smessage As String) Implements WcfClientClass.IService1.WcfToWcf
+            Clients.SendToListUser(sId, smessage, "WCF")
         End Sub
         Public Shared Sub ServerSay(sMessage As String)
 
