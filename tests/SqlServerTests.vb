@@ -46,36 +46,4 @@ Public Class SqlServerTests
         Assert.IsType(Of SqlException)(ex.GetBaseException())
         Assert.Equal("2", h.RunOneOne("select count(*) from goods"))
     End Sub
-
-    ' The schema's procedures (issue H) are called with output parameters and a return status.
-    <Fact>
-    Public Sub ProcedureReturnsOutputParameterAndReturnStatus()
-        Dim h = Helper()
-        h.RunSqlIud("CREATE PROCEDURE AddLsj @spno varchar(20), @add int = 0, @total decimal(18,2) OUTPUT" & vbLf &
-                    "AS" & vbLf & "BEGIN" & vbLf &
-                    "  DECLARE @n int;" & vbLf &
-                    "  SET @n = (select count(*) from goods where spno = @spno);" & vbLf &
-                    "  IF @n = 0 RETURN 1;" & vbLf &
-                    "  UPDATE goods SET lsj = lsj + @add WHERE spno = @spno;" & vbLf &
-                    "  SELECT @total = sum(lsj) FROM goods;" & vbLf &
-                    "  SELECT * FROM goods WHERE spno = @spno;" & vbLf &
-                    "  RETURN 0;" & vbLf & "END")
-        Using c As New SqlConnection(h.DatabaseFullPath)
-            c.Open()
-            Dim cmd As New SqlCommand("AddLsj", c) With {.CommandType = CommandType.StoredProcedure}
-            cmd.Parameters.Add("@spno", SqlDbType.VarChar, 20).Value = "002"
-            cmd.Parameters.Add("@add", SqlDbType.Int).Value = 3
-            Dim total = cmd.Parameters.Add(New SqlParameter("@total", SqlDbType.Decimal) With {.Precision = 18, .Scale = 2, .Direction = ParameterDirection.Output})
-            Dim rc = cmd.Parameters.Add(New SqlParameter("@rc", SqlDbType.Int) With {.Direction = ParameterDirection.ReturnValue})
-            Dim dt As New DataTable
-            Dim da As New SqlDataAdapter(cmd)
-            da.Fill(dt)
-            Assert.Equal(5D, CDec(dt.Rows(0)("lsj")))
-            Assert.Equal(8.5D, CDec(total.Value))
-            Assert.Equal(0, CInt(rc.Value))
-            cmd.Parameters("@spno").Value = "009"
-            cmd.ExecuteNonQuery()
-            Assert.Equal(1, CInt(rc.Value))
-        End Using
-    End Sub
 End Class

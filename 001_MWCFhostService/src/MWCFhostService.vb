@@ -11,7 +11,6 @@ Imports System.IO
 Imports System.IO.Compression
 Imports System.Text.RegularExpressions
 Imports System.Text
-Imports WcfClientClass
 Imports System.Timers
 Imports System.Threading
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
@@ -229,13 +228,13 @@ Public Class MWCFhostService
         httpPort = MicrocodeShared.MicrocodeStrIoClass.GetS.RIni(sFile, "wcf", "httpPort", "8523")
         httpCallBackPort = MicrocodeShared.MicrocodeStrIoClass.GetS.RIni(sFile, "wcf", "httpCallBackPort", "8524")
 
-        DataTime = MicrocodeShared.MicrocodeStrIoClass.GetS.RIni(sFile, "wcf", "datatime", "10000")
+        DataTime = CInt(Val(MicrocodeShared.MicrocodeStrIoClass.GetS.RIni(sFile, "wcf", "datatime", "10000")))
 
         AllTime = Val(MicrocodeShared.MicrocodeStrIoClass.GetS.RIni(sFile, "wcf", "AllTime", "172800"))
         '-----1个小时------
         If AllTime <= 3600 Then AllTime = 172800
         SyncTimeSpan = CInt(Val(MicrocodeShared.MicrocodeStrIoClass.GetS.RIni(sFile, "wcf", "SyncTimeSpan", "-300")))
-        XsTime = MicrocodeShared.MicrocodeStrIoClass.GetS.RIni(sFile, "wcf", "XsTime", "10000")
+        XsTime = CInt(Val(MicrocodeShared.MicrocodeStrIoClass.GetS.RIni(sFile, "wcf", "XsTime", "10000")))
         XsNum = CInt(Val(MicrocodeShared.MicrocodeStrIoClass.GetS.RIni(sFile, "wcf", "XsNum", "3")))
         XsDelNum = CInt(Val(MicrocodeShared.MicrocodeStrIoClass.GetS.RIni(sFile, "wcf", "XsDelNum", "3")))
         EndIp = MicrocodeShared.MicrocodeStrIoClass.GetS.RIni(sFile, "host", "EndIp", "Wan")
@@ -243,7 +242,7 @@ Public Class MWCFhostService
         WanMode = MicrocodeShared.MicrocodeStrIoClass.GetS.RIni(sFile, "host", "WanMode", "WEB")
         sDownLoadPath = MicrocodeShared.MicrocodeStrIoClass.GetS.RIni(sFile, "File", "sDownLoadPath", "@path/DownLoad")
         sDownLoadPath = ReplPath(sDownLoadPath)
-        sMessagePath = MicrocodeShared.MicrocodeStrIoClass.GetS.RIni(sFile, "File", "sMessagePath", "@Path\Message")
+        sMessagePath = MicrocodeShared.MicrocodeStrIoClass.GetS.RIni(sFile, "File", "sMessagePath", "@Path/Message")
         sMessagePath = ReplPath(sMessagePath)
         sDataPath = MicrocodeShared.MicrocodeStrIoClass.GetS.RIni(sFile, "File", "sDataPath", "@Path/Data")
         sDataPath = ReplPath(sDataPath)
@@ -288,7 +287,7 @@ Public Class MWCFhostService
             If My.Computer.FileSystem.DirectoryExists(sWinDir) = False Then My.Computer.FileSystem.CreateDirectory(sWinDir)
             Dim sFile1 As String = sWinDir & "\Microcode.Ini"
             MicrocodeShared.MicrocodeStrIoClass.GetS.WIni(sFile1, "Path", "CODS", System.AppDomain.CurrentDomain.SetupInformation.ApplicationBase)
-            If My.Computer.FileSystem.DirectoryExists(System.AppDomain.CurrentDomain.SetupInformation.ApplicationBase & "xsData") = False Then My.Computer.FileSystem.CreateDirectory(System.AppDomain.CurrentDomain.SetupInformation.ApplicationBase & "xsData")
+            If My.Computer.FileSystem.DirectoryExists(System.AppDomain.CurrentDomain.SetupInformation.ApplicationBase & "XsData") = False Then My.Computer.FileSystem.CreateDirectory(System.AppDomain.CurrentDomain.SetupInformation.ApplicationBase & "XsData")
             LoadSetup()
             MakeLogFile()
             WriteFile(sLogFile, "【OnStart】开始启动Wcf宿主进程...", "APP")
@@ -398,12 +397,17 @@ Public Class MWCFhostService
             BIWeb.OpenTimeout = New TimeSpan(0, 1, 10)
             BIWeb.CloseTimeout = New TimeSpan(0, 1, 10)
             BIWeb.Security.Mode = WSDualHttpSecurityMode.None
+            ' Mono hosts net.tcp only: it has no WSDualHttpBinding (ReaderQuotas is Nothing, Open throws NotImplementedException),
+            ' and its named pipe serves no duplex client and keeps its accept threads after the host is closed
+            Dim dMono As Boolean = Not Type.GetType("Mono.Runtime") Is Nothing
+            If Not dMono Then
             BIWeb.ReaderQuotas.MaxArrayLength = Int32.MaxValue
             BIWeb.ReaderQuotas.MaxStringContentLength = Int32.MaxValue
             BIWeb.ReaderQuotas.MaxNameTableCharCount = Int32.MaxValue
             BIWeb.ReaderQuotas.MaxDepth = 64
             BIWeb.ReaderQuotas.MaxBytesPerRead = Int32.MaxValue
             BIWeb.TransactionFlow = True
+            End If
 
             Dim TcpBinding As New NetTcpBinding()
             TcpBinding.TransactionFlow = True
@@ -446,10 +450,11 @@ Public Class MWCFhostService
                     DirectCast(behavior2, ServiceDebugBehavior).IncludeExceptionDetailInFaults = True
                 End If
             Next
-            myCods.AddServiceEndpoint(GetType(WcfClientClass.IService1), BIWeb, "")
+            If Not dMono Then myCods.AddServiceEndpoint(GetType(WcfClientClass.IService1), BIWeb, "")
             myCods.AddServiceEndpoint(GetType(WcfClientClass.IService1), TcpBinding, "")
-            myCods.AddServiceEndpoint(GetType(WcfClientClass.IService1), NextBinding, "")
+            If Not dMono Then myCods.AddServiceEndpoint(GetType(WcfClientClass.IService1), NextBinding, "")
             myCods.Open()
+            System.Transactions.Transaction.Current = Nothing ' Mono's net.tcp listener leaves its own TransactionScope on this thread
             WriteFile(sLogFile, "【HostMeWcf】HostWcf成功 ", "APP")
             bResult = True
         Catch ex As Exception
@@ -826,7 +831,7 @@ Public Class MWCFhostService
         If Not My.Computer.FileSystem.DirectoryExists(_path) Then Return
         '对某个目录的文件搜索,GetFiles 返回符合搜索条件的字符串数组
         If IO.Directory.GetFiles(_path).Length <= 0 Then Return
-        Dim sFileSetup As String = Me._Path & "\ParaSetup.ini"
+        Dim sFileSetup As String = Me._Path & "\ParaSetup.Ini"
 
         Dim _md As String = MicrocodeShared.MicrocodeStrIoClass.GetS.RIni(sFileSetup, "tmc", "md", "")
 
@@ -1010,10 +1015,10 @@ Public Class MWCFhostService
         Dim sOldVbs As String = ""
         Dim sFolder As String = _UpdatePath & "\AutoRun\Temp"
         Dim sRunBat As String = ""
-        If Not My.Computer.FileSystem.FileExists(_UpdatePath & "\AutoRun\setup.ini") Then
+        If Not My.Computer.FileSystem.FileExists(_UpdatePath & "\AutoRun\Setup.Ini") Then
             Exit Sub
         End If
-        sOldVbs = MicrocodeShared.MicrocodeStrIoClass.GetS.RIni(_UpdatePath & "\AutoRun\setup.ini", "Run", "RunOk", "N")
+        sOldVbs = MicrocodeShared.MicrocodeStrIoClass.GetS.RIni(_UpdatePath & "\AutoRun\Setup.Ini", "Run", "RunOk", "N")
         If UCase(sOldVbs) = "Y" Then
             Exit Sub
         End If
@@ -1035,7 +1040,7 @@ Public Class MWCFhostService
         End If
         sRunBat = MicrocodeShared.MicrocodeStrIoClass.GetS.RIni(sFolder & "\Run.Ini", "RunMode", "RunMode", "")
         If Not UCase(sRunBat) = "NOW_CODS" Then
-            MicrocodeShared.MicrocodeStrIoClass.GetS.WIni(_UpdatePath & "\AutoRun\setup.ini", "Run", "RunOk", "Y")
+            MicrocodeShared.MicrocodeStrIoClass.GetS.WIni(_UpdatePath & "\AutoRun\Setup.Ini", "Run", "RunOk", "Y")
             Exit Sub
         End If
 
@@ -1052,8 +1057,8 @@ Public Class MWCFhostService
         End If
         My.Computer.FileSystem.DeleteDirectory(sFolder, FileIO.DeleteDirectoryOption.DeleteAllContents)
         If bCanRun Then
-            MicrocodeShared.MicrocodeStrIoClass.GetS.WIni(_UpdatePath & "\AutoRun\setup.ini", "Run", "RunOk", "Y")
-            MicrocodeShared.MicrocodeStrIoClass.GetS.WIni(_UpdatePath & "\AutoRun\setup.ini", "HT", "UPdateOk", "OK")
+            MicrocodeShared.MicrocodeStrIoClass.GetS.WIni(_UpdatePath & "\AutoRun\Setup.Ini", "Run", "RunOk", "Y")
+            MicrocodeShared.MicrocodeStrIoClass.GetS.WIni(_UpdatePath & "\AutoRun\Setup.Ini", "HT", "UPdateOk", "OK")
         End If
     End Sub
     Protected Overrides Sub OnCustomCommand(ByVal command As Integer)
@@ -1141,7 +1146,7 @@ Public Class MWCFhostService
         ' Wait at most 10 seconds for the batch file to finish.
         proc.WaitForExit(10000)
 
-        Dim nExit As Integer = proc.ExitCode
+        Dim nExit As Integer = If(proc.HasExited, proc.ExitCode, 1)
         If ((nExit > 0) _
            And (proc.HasExited = False)) Then
             ProcessBatchFile = 1
@@ -1517,12 +1522,12 @@ Public Class MWCFhostService
         Return DateTime.Parse(sData & " " & sTime)
     End Function
     Public Sub ClearBackFiles()
-        Dim qqq As Integer = Val(MicrocodeShared.MicrocodeStrIoClass.GetS.RIni(_Path & "\ParaSetup.ini", "ACC_Backup", "accbackupDays", "5"))
-        Dim qqqbig As Integer = Val(MicrocodeShared.MicrocodeStrIoClass.GetS.RIni(_Path & "\ParaSetup.ini", "ACC_Backup", "accbackupBigDays", "5"))
+        Dim qqq As Integer = Val(MicrocodeShared.MicrocodeStrIoClass.GetS.RIni(_Path & "\ParaSetup.Ini", "ACC_Backup", "accbackupDays", "5"))
+        Dim qqqbig As Integer = Val(MicrocodeShared.MicrocodeStrIoClass.GetS.RIni(_Path & "\ParaSetup.Ini", "ACC_Backup", "accbackupBigDays", "5"))
 
         Dim iii As Integer = Val(MicrocodeShared.MicrocodeStrIoClass.GetS.RIni(_Path & "\ParaSetup.ini", "ACC_Backup", "XsdataDays", "30"))
 
-        Dim jjj As Integer = Val(MicrocodeShared.MicrocodeStrIoClass.GetS.RIni(_Path & "\ParaSetup.ini", "ACC_Backup", "LogFileDays", "5"))
+        Dim jjj As Integer = Val(MicrocodeShared.MicrocodeStrIoClass.GetS.RIni(_Path & "\ParaSetup.Ini", "ACC_Backup", "LogFileDays", "5"))
         Dim sdir As String = ""
 
         If My.Computer.FileSystem.DirectoryExists("d:\AccBackUp") Then

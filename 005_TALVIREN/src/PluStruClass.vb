@@ -301,7 +301,7 @@ Public Class PluStruClass
         End If
         Dim PType As Type = Oprop.PropertyType
         Oprop.SetValue(Me,
-                           sValue, Nothing)
+                           Convert.ChangeType(sValue, PType), Nothing)
     End Sub
 
     ''' <summary>
@@ -507,6 +507,7 @@ Public Class PluStruClass
             sTmcIp = HttpIp.Split(":")(0)
             sPort = HttpIp.Split(":")(1)
             Result = DLLCall.Connect(sTmcIp, sPort)
+            _ConnResult = Result
             If Result <= 0 Then
                 If dShowBox Then
                     MsgBox("sendtomc:->称连接失败" & HttpIp)
@@ -539,6 +540,8 @@ Public Class PluStruClass
                                 End If
 
                                 DLLCall.Disconnect(Result)
+                                Result = DLLCall.Connect(sTmcIp, sPort)
+                                _ConnResult = Result
 
                             End If
                         End If
@@ -550,9 +553,9 @@ Public Class PluStruClass
                         cReader.Dispose()
                         cReader = Nothing
                     End If
-                    ' Deletion depends only on reading the file to the end, not on every send
-                    ' succeeding. An exception skips the deletion.
-                    If dDelFile Then
+                    ' A file is deleted once the last scale has read it to the end, whether or not
+                    ' every send succeeded. An exception skips the deletion.
+                    If dDelFile And HttpIp Is tConfig(tConfig.Length - 1) Then
 
                         If My.Computer.FileSystem.FileExists(dFile.FullName) Then
                             My.Computer.FileSystem.DeleteFile(dFile.FullName)

@@ -21,7 +21,9 @@ Namespace MyWcf
   Public Sub Join(ByVal MeInfo As ClientInfoBase) Implements IService1.Join
    Try
     Dim myCallback As WcfClientClass.IServiceCallBack = OperationContext.Current.GetCallbackChannel(Of WcfClientClass.IServiceCallBack)()
-    Clients.AddClient(MeInfo, myCallback, OperationContext.Current.Channel)
+    SyncLock Clients
+     Clients.AddClient(MeInfo, myCallback, OperationContext.Current.Channel)
+    End SyncLock
     Dim mps As MessageProperties = OperationContext.Current.IncomingMessageProperties
     Dim rmep As RemoteEndpointMessageProperty
 
@@ -39,10 +41,14 @@ Namespace MyWcf
    End Try
   End Sub
   Public Sub FishLeave(ByVal sId As String) Implements IService1.FishLeave
-   Clients.RemoveClient(sId)
+   SyncLock Clients
+    Clients.RemoveClient(sId)
+   End SyncLock
   End Sub
   Public Sub CodsLeave(ByVal sId As String) Implements IService1.CodsLeave
-   Clients.RemoveClient(sId)
+   SyncLock Clients
+    Clients.RemoveClient(sId)
+   End SyncLock
   End Sub
   Function test() As String Implements IService1.test
 
@@ -53,7 +59,9 @@ Namespace MyWcf
   Public Sub ClientItemAdded()
   End Sub
   Public Function GetAllUser() As System.Collections.Generic.List(Of WcfClientClass.ClientInfoBase) Implements IService1.GetAllUser
-   Return Clients.Items
+   SyncLock Clients ' a copy: the reply is written after the lock, while other calls may join or leave
+    Return New List(Of WcfClientClass.ClientInfoBase)(Clients.Items)
+   End SyncLock
   End Function
 
   Public Sub ImAlive(ByVal sId As String) Implements IService1.ImAlive
