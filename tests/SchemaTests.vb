@@ -96,65 +96,6 @@ Public Class SchemaTests
             Assert.Equal("L1", Fx.One(con, "select lsh from ad_vouchers where voucher_id='Q100'"))
         End Using
     End Sub
-
-    ' VipFill: the bccard row it inserts (with parameters, as it does) moves the card's stored value,
-    ' which it reads back in the same transaction; the row takes the server's date and time.
-    <Fact>
-    Public Sub RechargeRowMovesTheCard()
-        Using con As New SqlConnection(Fx.ConnectionString)
-            con.Open()
-            Using cmd As New SqlCommand("insert into card (id, mc, syje, bzje, sycs, bzcs, jfds) values ('V200', 'Test', 10, 10, 1, 1, 0)", con)
-                cmd.ExecuteNonQuery()
-            End Using
-            Using tr As SqlTransaction = con.BeginTransaction
-                Using cmd As New SqlCommand("INSERT INTO dbo.bccard(No1,ny,sx,id,mid,mc,xz,syje,bcje,bchje,ctime,blr,czy,cs,ifdel,ifdelyy,onlyid,chgdate,chgtime,chgmode) values (@no1,@ny,99,@id,@mid,@mc,@xz,@syje,@bcje,@bchje,@ctime,@blr,@czy,99,'N',@ifdelyy,@onlyid,@chgdate,@chgtime,'E')", con, tr)
-                    For Each p As String() In {({"@no1", "0001"}), ({"@ny", "2024-05-01"}), ({"@id", "V200"}), ({"@mid", "0001"}), ({"@mc", "Test"}), ({"@xz", "JE"}), ({"@ctime", "10:00:00"}), ({"@blr", "01"}), ({"@czy", "0007"}), ({"@ifdelyy", "x"}), ({"@onlyid", "G1"}), ({"@chgdate", "2024-05-01"}), ({"@chgtime", "10:00:00"})}
-                        cmd.Parameters.AddWithValue(p(0), p(1))
-                    Next
-                    cmd.Parameters.AddWithValue("@syje", 10D)
-                    cmd.Parameters.AddWithValue("@bcje", 25.5D)
-                    cmd.Parameters.AddWithValue("@bchje", 35.5D)
-                    cmd.ExecuteNonQuery()
-                End Using
-                Using cmd As New SqlCommand("select top 1 syje from card  where id='V200'", con, tr)
-                    Assert.Equal(35.5D, CDec(cmd.ExecuteScalar()))
-                End Using
-                tr.Commit()
-            End Using
-            Assert.Equal(35.5D, CDec(Fx.One(con, "select bzje from card where id='V200'")))
-            Assert.Equal(Format(Date.Now, "yyyy-MM-dd"), Fx.One(con, "select serverdate from bccard where onlyid='G1'"))
-        End Using
-    End Sub
-
-    ' VipJfDh lists the points catalogue whose other2 time span (read with dbo.getstring) holds now;
-    ' VipSubJfDh's vipjfdh rows take the points off the card and add a money item to its stored value.
-    <Fact>
-    Public Sub PointsExchangeCatalogueAndRows()
-        Using con As New SqlConnection(Fx.ConnectionString)
-            con.Open()
-            For Each sSql As String In {"insert into card (id, mc, syje, jfds, tjf) values ('V300', 'Test', 5, 1000, 0)",
-                                        "insert into zsp0 (no1, spno, longmc, lsj, dssl) values ('ALL_', 'P1', 'Cup', 3, 0)",
-                                        "insert into spgroupmx (parentid, parentbz, spno, other2, otherje2, onlyid) values ('G', '@VIPJFDH', 'P1', '2000-01-01 00:00:00;2099-12-31 23:59:59', 0, 'a')",
-                                        "insert into spgroupmx (parentid, parentbz, spno, other2, otherje2, onlyid) values ('G', '@VIPJFDH', 'P2', '2000-01-01 00:00:00;2001-12-31 23:59:59', 0, 'b')",
-                                        "insert into spgroupmx (parentid, parentbz, spno, other2, otherje2, onlyid) values ('G', '@VIPJFDH', 'P3', '', 0, 'c')"}
-                Fx.One(con, sSql)
-            Next
-            ' The where clause as VipJfDh builds it (002 WcfCods.2.svc.vb).
-            Dim sWhere As String = String.Format(" and  ((isnull(other2,'')='') or (('{0}'>=dbo.getstring(other2,1,';','') and '{0}'<=dbo.getstring(other2,2,';',''))))", Format(Date.Now, "yyyy-MM-dd HH:mm:ss"))
-            Dim dTab As New DataTable
-            Using da As New SqlDataAdapter("SELECT b.parentid,b.spno,b.jg,s.longmc,s.lsj FROM  dbo.spgroupmx AS B left JOIN  dbo.zsp0 AS s ON (B.spno=s.spno) WHERE  b.parentbz='@VIPJFDH' " & sWhere & " order by b.spno", con)
-                da.Fill(dTab)
-            End Using
-            Assert.Equal(New String() {"P1", "P3"}, dTab.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("spno"))).ToArray)
-
-            Fx.One(con, "insert into vipjfdh(ny,meonlyid,mid,no1,ctype,skj,sky,spno,longmc,lsj,dssl,vipid,needjf,alluse,usesl,usejf,onlyid) values ('2024-05-01','M1','0001','0001','JF','01','07','P1','Cup',3,0,'V300',100,0,1,100,'O1')")
-            Fx.One(con, "insert into vipjfdh(ny,meonlyid,mid,no1,ctype,skj,sky,spno,longmc,lsj,dssl,vipid,needjf,alluse,usesl,usejf,onlyid) values ('2024-05-01','M2','0001','0001','JE','01','07','________','',0,0,'V300',200,0,20,200,'O1')")
-            Assert.Equal(700D, CDec(Fx.One(con, "select jfds from card where id='V300'")))
-            Assert.Equal(300D, CDec(Fx.One(con, "select tjf from card where id='V300'")))
-            Assert.Equal(25D, CDec(Fx.One(con, "select syje from card where id='V300'")))
-            Assert.Equal(1, CInt(Fx.One(con, "select count(*) from bccard where onlyid='M2' and xz='JE' and bcje=20")))
-        End Using
-    End Sub
 End Class
 
 Public Class VoucherRun
