@@ -4,8 +4,9 @@
 set -u
 cd "$(dirname "$0")"
 export MONO_IOMAP=all
-# the label-scale library stand-in is native (stubs/SMScaleAPI); 001 ships it beside TALVIREN.dll
+# the label-scale library stand-ins are native (stubs/SMScaleAPI, stubs/PBusDrv); 001 ships them beside TALVIREN.dll
 mkdir -p stubs/SMScaleAPI/bin && gcc -shared -fPIC -o stubs/SMScaleAPI/bin/libSMScaleAPI.so stubs/SMScaleAPI/SMScaleAPI.c -ldl || exit 1
+mkdir -p stubs/PBusDrv/bin && gcc -shared -fPIC -o stubs/PBusDrv/bin/libPBusDrv.so stubs/PBusDrv/PBusDrv.c -ldl || exit 1
 dotnet build Program.sln -nologo -v q -clp:ErrorsOnly || exit 1
 # the SQL Server stand-in (stubs/SqlServerStandIn) serves the SQL Server tests on 127.0.0.1:14330, fresh data each run
 sqldata=$(mktemp -d /tmp/sqlstandin.XXXXXX)

@@ -1,7 +1,7 @@
 /* Stand-in for SMScaleAPI.dll, the label-scale SDK that 005 TALVIREN's class DLLCall calls
-   (ConnectScale, SendLPlu, CloseConnect). There is no scale here: each call is appended as one line
+   (ConnectScale, SendLPlu, DelPluFile, CloseConnect). There is no scale here: each call is appended as one line
    to the file named by SMSCALE_LOG (default: SMScaleAPI.log beside this library), and the answers
-   are a scale's: a handle > 0 on connect, 6 (E_OK) on a sent record.
+   are a scale's: a handle > 0 on connect, 6 (E_OK) on a sent record or a delete.
    Build: gcc -shared -fPIC -o libSMScaleAPI.so SMScaleAPI.c -ldl  (Mono finds it beside TALVIREN.dll) */
 #define _GNU_SOURCE
 #include <dlfcn.h>
@@ -42,6 +42,11 @@ int SendLPlu(int handle, const char *plu) {
     memcpy(&no, plu, 4);
     memcpy(&price, plu + 12, 4);
     rec("SendLPlu %d PLUNo=%d UPrice=%d ItemCode=%.11s Name=%.101s", handle, no, price, plu + 32, plu + 192);
+    return 6;
+}
+
+int DelPluFile(int handle) {
+    rec("DelPluFile %d", handle);
     return 6;
 }
 
