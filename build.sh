@@ -16,6 +16,7 @@ trap 'kill $sqlpid 2>/dev/null; rm -rf "$sqldata"' EXIT
 for i in $(seq 50); do (exec 3<>/dev/tcp/127.0.0.1/14330) 2>/dev/null && break; sleep 0.2; done
 runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe)
 out=tests/bin/Debug
+rm -f "$out/results.xml"
 mono "$runner" "$out/Tests.dll" -noshadow -xml "$out/results.xml"
 rc=$?
 total=$(grep -o 'total="[0-9]*"' "$out/results.xml" | head -1 | grep -o '[0-9]*')

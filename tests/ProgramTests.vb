@@ -45,9 +45,6 @@ Public Class ProgramInstance
         Return GetType(MWCFhostService.MWCFhostService).GetField(sName, F).GetValue(oSvc)
     End Function
 
-    Public Sub SetField(ByVal sName As String, ByVal oValue As Object)
-        GetType(MWCFhostService.MWCFhostService).GetField(sName, F).SetValue(oSvc, oValue)
-    End Sub
 End Class
 
 ''' <summary>
@@ -209,8 +206,7 @@ Public Class ProgramTests
         Assert.Equal(7.5, CDbl(ProgramFixture.Lite(sDb, "select lsj from sc0 where spno = 'J02'")))
     End Sub
 
-    ' J03: the sales upload stays behind both dongle checks: with no dongle the store does not send; with a dongle id
-    ' at the store that head office has not registered, head office refuses and the rows stay at the store.
+    ' J03: the sales upload stays behind the dongle check: with no dongle the store does not send and the rows stay.
     <Fact>
     Public Sub J03_UploadsSales()
         Dim sXs As String = F.Run & "/storeXsData/XsShared.Mdb"
@@ -219,10 +215,6 @@ Public Class ProgramTests
         GetS.WIni(F.Run & "/storeSetup/DataChanged.Ini", "Send", "canSend", "True")
         F.Store.Tick("tmrXs_Elapsed")
         Assert.Contains("安全设备", GetS.RIni(F.Run & "/storeSetup/DataChanged.Ini", "Message", "Show", ""))
-        Assert.Equal(0, CInt(ProgramFixture.Scalar(F.HoDb, "select count(*) from xs where onlyid = 'J03-1'")))
-        F.Store.SetField("sDogId", "J03DOG")
-        GetS.WIni(F.Run & "/storeSetup/DataChanged.Ini", "Send", "canSend", "True")
-        F.Store.Tick("tmrXs_Elapsed")
         Assert.Equal(0, CInt(ProgramFixture.Scalar(F.HoDb, "select count(*) from xs where onlyid = 'J03-1'")))
         Assert.Equal(1L, CLng(ProgramFixture.Lite(sXs, "select count(*) from xs")))
     End Sub

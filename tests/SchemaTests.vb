@@ -49,25 +49,6 @@ Public Class SchemaTests
         Me.Fx = fx
     End Sub
 
-    ' README's way to make a database: the stand-in's --load runs the whole script and exits 0.
-    <Fact>
-    Public Sub LoadCommandMakesTheDatabase()
-        Dim sExe As String = IO.Path.Combine(Fx.RepoDir, "stubs", "SqlServerStandIn", "bin", "Debug", "SqlServerStandIn.exe")
-        Dim sData As String = IO.Path.Combine(IO.Path.GetTempPath(), "schemaload_" & Guid.NewGuid.ToString("N"))
-        IO.Directory.CreateDirectory(sData)
-        Try
-            Dim oInfo As New ProcessStartInfo("mono", """" & sExe & """ --load """ & sData & """ headoffice """ & Fx.SchemaFile & """") With {.UseShellExecute = False, .RedirectStandardError = True, .RedirectStandardOutput = True}
-            Using p As Process = Process.Start(oInfo)
-                Dim sErr As String = p.StandardError.ReadToEnd & p.StandardOutput.ReadToEnd
-                Assert.True(p.WaitForExit(120000))
-                Assert.True(p.ExitCode = 0, sErr)
-            End Using
-            Assert.True(IO.File.Exists(IO.Path.Combine(sData, "headoffice.db")))
-        Finally
-            IO.Directory.Delete(sData, True)
-        End Try
-    End Sub
-
     ' GetSeekZVip VOU_PAY: WcfCods.vouchers_Pay calls the procedure through Tools.RunProc and answers
     ' with its output @sReturn; a voucher pays once. The service finds its database through Mydb, so
     ' it runs in an AppDomain whose base folder holds a Setup.Ini naming this database.

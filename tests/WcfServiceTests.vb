@@ -69,9 +69,7 @@ Public Class WcfServiceFixture
         Dim nPort As Integer = CType(oPort.LocalEndpoint, IPEndPoint).Port
         oPort.Stop()
         Uri = "net.tcp://127.0.0.1:" & nPort & "/WcfCods"
-        ' Enlist=false: on Mono, opening a WCF channel leaves a transaction on the thread that opened it
-        ' (the LANEND relay opens one on a service thread), which a connection would then try to join.
-        ConnStr = "server=127.0.0.1,14330;database=wcf002_" & DateTime.Now.Ticks & ";uid=sa;pwd=sa;Enlist=false"
+        ConnStr = "server=127.0.0.1,14330;database=wcf002_" & DateTime.Now.Ticks & ";uid=sa;pwd=sa"
         ' Upstream of the LANEND relay is this same service, answering as head office (Gateway=END).
         WriteRunFile("Setup.Ini", "[Mydb]" & vbLf & "ConnectionString=" & ConnStr & vbLf &
                      "[wcf]" & vbLf & "ServerIp=127.0.0.1" & vbLf & "WcfPort=" & nPort & vbLf & "WcfInstance=WcfCods" & vbLf & "Gateway=END" & vbLf)
@@ -151,11 +149,19 @@ Public Class WcfServiceTests
     Private Function Call_(Of T)(ByVal oCall As Func(Of WcfProxy.Service1Client, T)) As T
         Dim oClient As WcfProxy.Service1Client = F.Client()
         Try
+            Opened(oClient)
             Return oCall(oClient)
         Finally
             oClient.Abort()
         End Try
     End Function
+
+    ''' <summary>Opens a POS client as on Windows: Mono's channel factory leaves a transaction of its own on the thread
+    ''' that opened it (008's CreateClient drops it too), which the calls would carry and this thread's connections join.</summary>
+    Private Shared Sub Opened(ByVal oClient As WcfProxy.Service1Client)
+        oClient.Open()
+        System.Transactions.Transaction.Current = Nothing
+    End Sub
 
     Private Shared Function AsText(ByVal b As Byte()) As String
         Return System.Text.Encoding.Default.GetString(b)
@@ -204,7 +210,7 @@ Public Class WcfServiceTests
         Assert.Equal(50D, CDec(F.Scalar("SELECT usejf FROM vipjfdh WHERE vipid = 'V13' AND onlyid = 'ONLY13'")))
     End Sub
 
-    ' J14: a times-card consumption is accepted and answers the card's counts before and after.
+    ' J14: a times-card consumption takes the count off the card and answers the card's counts before and after.
     <Fact>
     Public Sub J14_TimesConsumption()
         F.Sql(Card & "('V14', '0001', 'Zhao', '4', 'p', '', '2000-01-01', '2099-12-31', 'G14', 0, 0, 5, 5, 0, 0, 0, 0)")
@@ -217,7 +223,9 @@ Public Class WcfServiceTests
         oSub.Rows.Add("C", "Z", "G14", "V14", "计次.1", "L14", "", 1D, 0D)
         Dim oRet As DataTable = DSClass.UnZipDataTable(Call_(Function(c) c.VipJzSub("", "0001", "01", "0007", "2024-01-01", "L0001", "ONLY14", New Byte() {}, DSClass.ZipDataTable(oSub))))
         Assert.Equal("OK", oRet.TableName)
-        Assert.Equal(2, oRet.Select("id = 'V14' AND mode = 'C'").Length)
+        Assert.Equal(5D, CDec(oRet.Select("id = 'V14' AND mode = 'C' AND QH = 'Q'")(0)("je")))
+        Assert.Equal(4D, CDec(oRet.Select("id = 'V14' AND mode = 'C' AND QH = 'H'")(0)("je")))
+        Assert.Equal(4D, CDec(F.Scalar("SELECT sycs FROM card WHERE id = 'V14'")))
     End Sub
 
     ' J15: the password change stays behind the dongle check: with no registered dongle it is refused and the card keeps its password.
@@ -314,6 +322,7 @@ Public Class WcfServiceTests
         Inherits WcfProxy.Service1Client
         Public Sub New(ByVal oCallBack As Object, ByVal oFix As WcfServiceFixture)
             MyBase.New(New InstanceContext(oCallBack), WcfServiceFixture.TcpBinding(), New EndpointAddress(oFix.Uri))
+            Opened(Me)
         End Sub
         Public ReadOnly Property Ops As WcfProxy.IService1
             Get
@@ -376,4 +385,47 @@ Public Class WcfServiceTests
     Public Sub J23_ServerTime()
         Assert.Matches("^\d{4}-\d{2}-\d{2},\d{2}:\d{2}:\d{2}$", Call_(Function(c) c.getServerDateTime("", "0001", "01", "", "")))
     End Sub
+
+    ' Upstream outage: with head office down a store's call fails; the same thread then opens a local database
+    ' and, once head office is up (this service), a new connection (J08's getServerDateTime, as tmrheart calls it).
+    <Fact>
+    Public Sub UpstreamOutageLeavesTheThreadWorking()
+        Dim oPort As New TcpListener(IPAddress.Loopback, 0)
+        oPort.Start()
+        Dim nDown As Integer = CType(oPort.LocalEndpoint, IPEndPoint).Port
+        oPort.Stop()
+        Dim sDir As String = Path.Combine(Path.GetTempPath(), "outage_" & Guid.NewGuid.ToString("N")) & "/"
+        Directory.CreateDirectory(sDir & "Data")
+        File.WriteAllText(sDir & "Setup.Ini", "[wcf]" & vbLf & "WcfMode=LOCAL" & vbLf & "Dbtype=Sqlite" & vbLf & "ServerIp=127.0.0.1" & vbLf & "WcfInstance=WcfCods" & vbLf & "WcfPort=" & nDown & vbLf)
+        Dim oDomain As AppDomain = AppDomain.CreateDomain("Outage", Nothing, New AppDomainSetup With {.ApplicationBase = sDir})
+        Try
+            Dim oRun As OutageRun = CType(oDomain.CreateInstanceFromAndUnwrap(GetType(OutageRun).Assembly.Location, GetType(OutageRun).FullName), OutageRun)
+            Assert.Equal("down: none, local: ok, up: connected", oRun.Run(sDir & "Setup.Ini", New Uri(F.Uri).Port))
+        Finally
+            AppDomain.Unload(oDomain)
+        End Try
+        Directory.Delete(sDir, True)
+    End Sub
+End Class
+
+''' <summary>A store's AccWcfData (as 001's timers make it) and its local database, on one thread.</summary>
+Public Class OutageRun
+    Inherits MarshalByRefObject
+
+    Public Function Run(ByVal sSetupFile As String, ByVal nUpPort As Integer) As String
+        Dim oAcc As New GetWcfDataSet.AccWcfData(sSetupFile, GetWcfDataSet.AccWcfData.SendMode.FromServer)
+        Dim sDown As String = If(oAcc.getServerDateTime(), "none")
+        oAcc.Dispose()
+        Dim oDb As New DbFactory.DbFactory(DbFactory.DbFactory.DbType.Sqlite)
+        oDb.Path = AppDomain.CurrentDomain.SetupInformation.ApplicationBase & "Data\"
+        oDb.DbName = "AccData.Mdb"
+        oDb.CreateDB()
+        Dim sLocal As String = If(oDb.RunSqlIud("create table t (a int)"), "ok", "failed")
+        oDb.Close()
+        MicrocodeShared.MicrocodeStrIoClass.GetS.WIni(sSetupFile, "wcf", "WcfPort", nUpPort)
+        oAcc = New GetWcfDataSet.AccWcfData(sSetupFile, GetWcfDataSet.AccWcfData.SendMode.FromServer)
+        Dim sUp As String = If(oAcc.getServerDateTime() Is Nothing, "failed", "connected")
+        oAcc.Dispose()
+        Return "down: " & sDown & ", local: " & sLocal & ", up: " & sUp
+    End Function
 End Class

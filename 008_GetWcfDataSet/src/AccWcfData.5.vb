@@ -390,6 +390,7 @@ Partial Public Class AccWcfData
 
             Threading.Thread.Sleep(nSleep)
             myCodsClient.test()
+            System.Transactions.Transaction.Current = Nothing ' Mono's, see CloseClient: no later call on this thread joins it
             RemoteServer = sRemoteServer
             SaveOkLogin()
 
@@ -405,14 +406,15 @@ Partial Public Class AccWcfData
         If Not myCodsClient Is Nothing Then
             Try
                 ' Mono's net.tcp channel factory leaves its own TransactionScope on the thread that opened it and
-                ' completes it on Close, after which every Transaction.Current there throws: drop it first
+                ' completes it on Close, after which every Transaction.Current there throws: drop it first. A client
+                ' is closed once: after a failed connect Abort throws, and closing it again reopens its factory.
                 System.Transactions.Transaction.Current = Nothing
                 myCodsClient.Abort() ' a graceful Close() of a duplex net.tcp client waits out its CloseTimeout on Mono
+                myCodsClient.ChannelFactory.Close()
+                myCodsClient.Abort()
             Catch ex As Exception
 
             End Try
-            myCodsClient.ChannelFactory.Close()
-            myCodsClient.Abort()
             myCodsClient = Nothing
         End If
     End Sub

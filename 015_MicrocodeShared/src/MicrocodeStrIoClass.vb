@@ -44,6 +44,7 @@ Public Class MicrocodeStrIoClass
                     oIni.Save(sFile)
                     Return True
                 Catch ex As Exception
+                    sLastFile = Nothing
                     Return False
                 End Try
             End SyncLock
@@ -61,9 +62,18 @@ Public Class MicrocodeStrIoClass
             Return oValue
         End Function
 
+        ' the last file parsed, kept while its path, length and write time stay the same
+        Private Shared sLastFile As String, nLastLength As Long, dLastWrite As Date, oLastIni As IniGale.IniGale
+
         Friend Shared Function LoadIni(ByVal sFile As String) As IniGale.IniGale
+            Dim oInfo As New FileInfo(sFile)
+            If oInfo.Exists AndAlso sFile = sLastFile AndAlso oInfo.Length = nLastLength AndAlso oInfo.LastWriteTimeUtc = dLastWrite Then Return oLastIni
             Dim oIni As New IniGale.IniGale
-            If File.Exists(sFile) Then oIni.Load(sFile)
+            sLastFile = Nothing
+            If oInfo.Exists Then
+                oIni.Load(sFile)
+                sLastFile = sFile : nLastLength = oInfo.Length : dLastWrite = oInfo.LastWriteTimeUtc : oLastIni = oIni
+            End If
             Return oIni
         End Function
 

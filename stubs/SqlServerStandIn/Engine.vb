@@ -565,8 +565,7 @@ Public Class Session
     End Function
 
     ' ---- T-SQL to SQLite ----
-    ''' <summary>dbo.f(...) calls expanded, dbo. dropped, ISNULL, GETDATE(), TOP, + between strings, (max),
-    ''' CLUSTERED, ON [PRIMARY] and IDENTITY put into SQLite's words.</summary>
+    ''' <summary>dbo.f(...) calls expanded, dbo. dropped, ISNULL, GETDATE(), TOP and + between strings put into SQLite's words.</summary>
     Private Function Rewrite(src As List(Of Tok), vars As Dictionary(Of String, Var)) As String
         Dim t As New List(Of Tok)(src)
         ExpandFunctions(t)
@@ -579,15 +578,8 @@ Public Class Session
             ElseIf k.Is("getdate") AndAlso n > 0 AndAlso t(n).T = "(" AndAlso NextNw(t, n + 1) > 0 AndAlso t(NextNw(t, n + 1)).T = ")" Then
                 t.RemoveRange(i, NextNw(t, n + 1) - i + 1)
                 t.Insert(i, New Tok("w"c, "(strftime('%Y-%m-%d %H:%M:%f','now','localtime'))"))
-            ElseIf k.Is("clustered") OrElse k.Is("nonclustered") Then
-                t.RemoveAt(i)
-            ElseIf k.Is("on") AndAlso n > 0 AndAlso t(n).Is("primary") Then
-                t.RemoveRange(i, n - i + 1)
-            ElseIf k.T = "(" AndAlso n > 0 AndAlso t(n).Is("max") AndAlso NextNw(t, n + 1) > 0 AndAlso t(NextNw(t, n + 1)).T = ")" Then
-                t.RemoveRange(i, NextNw(t, n + 1) - i + 1)
             End If
         Next
-        If t.Count > 0 AndAlso NextNw(t, 0) >= 0 AndAlso t(NextNw(t, 0)).Is("CREATE") Then Identity(t)
         Top(t)
         Plus(t, Function(v) vars IsNot Nothing AndAlso vars.ContainsKey(v) AndAlso If(vars(v).Type <> "", IsTextType(vars(v).Type), TypeOf vars(v).Value Is String))
         Return Join(t)
@@ -621,24 +613,6 @@ Public Class Session
             End If
             i += 1
         End While
-    End Sub
-
-    ''' <summary>int IDENTITY(1,1) becomes INTEGER PRIMARY KEY AUTOINCREMENT; another PRIMARY KEY then becomes UNIQUE.</summary>
-    Private Shared Sub Identity(t As List(Of Tok))
-        Dim i = t.FindIndex(Function(k) k.Is("identity"))
-        If i < 0 Then Return
-        Dim j = NextNw(t, i + 1), last = i
-        If j > 0 AndAlso t(j).T = "(" Then last = MatchParen(t, j)
-        t.RemoveRange(i, last - i + 1)
-        t.Insert(i, New Tok("w"c, "PRIMARY KEY AUTOINCREMENT"))
-        Dim ty = PrevNw(t, i - 1)
-        If ty >= 0 AndAlso t(ty).K = "w"c Then t(ty) = New Tok("w"c, "INTEGER")
-        For m = t.Count - 1 To 0 Step -1
-            Dim n = NextNw(t, m + 1)
-            If m <> i AndAlso t(m).Is("primary") AndAlso n > 0 AndAlso t(n).Is("key") Then
-                t.RemoveRange(m, n - m + 1) : t.Insert(m, New Tok("w"c, "UNIQUE"))
-            End If
-        Next
     End Sub
 
     ''' <summary>SELECT [DISTINCT] TOP n ... becomes SELECT ... LIMIT n at the end of that SELECT.</summary>

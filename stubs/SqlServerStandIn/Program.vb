@@ -5,8 +5,7 @@
 ' It answers PRELOGIN without encryption, takes any LOGIN7, runs SQL batches, RPC calls (sp_executesql, sp_helpindex
 ' and procedures kept in the database) and transaction-manager begin/commit/rollback.
 ' Statements are split on ";" and run on SQLite after these T-SQL rewrites: TOP n -> LIMIT n, ISNULL -> ifnull,
-' GETDATE() -> local time text (sent as datetime), dbo. dropped, N'..' -> '..', + between strings -> ||, nvarchar(max) -> nvarchar,
-' CLUSTERED and ON [PRIMARY] dropped, int IDENTITY -> INTEGER PRIMARY KEY AUTOINCREMENT, BEGIN/COMMIT/ROLLBACK
+' GETDATE() -> local time text (sent as datetime), dbo. dropped, N'..' -> '..', + between strings -> ||, BEGIN/COMMIT/ROLLBACK
 ' TRANSACTION on the session's own SQLite connection, and dbo.f(x, y) expanded inline.
 ' The procedure and function forms it runs (one statement per ";"; no BEGIN..END blocks inside):
 '     CREATE PROCEDURE Name @a varchar(20), @b int = 0, @c decimal(18,2) OUTPUT

@@ -1095,6 +1095,16 @@ BEGIN
     FROM card WHERE card.id = NEW.vipid AND NEW.ctype IN ('JE', 'CS');
 END
 GO
+-- A consumption (VipJzSub) inserts one xsvipsub_m row per item and reads the card back: an item
+-- whose balance it reports (tag Z or ?) moves the card by its type, viptype before its '.':
+-- 积分 points (jfds + je, jfje + je1); 支付, 现金卡, 代金 stored value (syje - je); 领用, 计次, 套餐 times (sycs - je).
+CREATE TRIGGER xsvipsub_m_moves_card AFTER INSERT ON xsvipsub_m WHEN NEW.tag IN ('Z', '?')
+BEGIN
+  UPDATE card SET jfds = ifnull(jfds, 0) + NEW.je, jfje = ifnull(jfje, 0) + NEW.je1 WHERE id = NEW.vipid AND substr(NEW.viptype || '.', 1, instr(NEW.viptype || '.', '.') - 1) = '积分';
+  UPDATE card SET syje = ifnull(syje, 0) - NEW.je WHERE id = NEW.vipid AND substr(NEW.viptype || '.', 1, instr(NEW.viptype || '.', '.') - 1) IN ('支付', '现金卡', '代金');
+  UPDATE card SET sycs = ifnull(sycs, 0) - NEW.je WHERE id = NEW.vipid AND substr(NEW.viptype || '.', 1, instr(NEW.viptype || '.', '.') - 1) IN ('领用', '计次', '套餐');
+END
+GO
 -- The n-th field of @s split at @sep (n = 1 or 2, as VipJfDh reads a "from;to" time span); @def
 -- when the field is not there. Like the triggers, the expression is in SQLite's words (instr,
 -- substr): the stand-in expands a call inline and runs it on SQLite.
