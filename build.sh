@@ -12,8 +12,15 @@ dotnet build Program.sln -nologo -v q -clp:ErrorsOnly || exit 1
 sqldata=$(mktemp -d /tmp/sqlstandin.XXXXXX)
 mono stubs/SqlServerStandIn/bin/Debug/SqlServerStandIn.exe 14330 "$sqldata" >"$sqldata/standin.log" 2>&1 &
 sqlpid=$!
-trap 'kill $sqlpid 2>/dev/null; rm -rf "$sqldata"' EXIT
-for i in $(seq 50); do (exec 3<>/dev/tcp/127.0.0.1/14330) 2>/dev/null && break; sleep 0.2; done
+# the market-server stand-in (stubs/MarketServer) serves the discovery test on 127.0.0.1:18080; the test adds its rows
+# to the data file MARKET_DATA
+export MARKET_DATA="$sqldata/market.db"
+mono stubs/MarketServer/bin/Debug/MarketServer.exe 18080 "$MARKET_DATA" >"$sqldata/market.log" 2>&1 &
+marketpid=$!
+trap 'kill $sqlpid $marketpid 2>/dev/null; rm -rf "$sqldata"' EXIT
+for port in 14330 18080; do
+  for i in $(seq 50); do (exec 3<>/dev/tcp/127.0.0.1/$port) 2>/dev/null && break; sleep 0.2; done
+done
 runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe)
 out=tests/bin/Debug
 rm -f "$out/results.xml"

@@ -7,8 +7,9 @@
 # written into the instances' Setup.Ini when they are first laid out).
 # mono-service sets ApplicationBase to the current folder without a trailing "/": AppBase & "\Setup.Ini" is
 # <run>/<name>/Setup.Ini, while AppBase & "Setup\" is the sibling folder <run>/<name>Setup/ (so are Data, Log,
-# Update, XsData ...). The setup files are 001_MWCFhostService/src/Setup/{HeadOffice,Store}: Setup.Ini goes into
-# <run>/<name>/, each subfolder X into <run>/<name>X/. Files already in a run folder are kept.
+# Update, XsData ...); <run>/<name>/Setup is a link to <run>/<name>Setup/. The setup files are
+# 001_MWCFhostService/src/Setup/{HeadOffice,Store}: Setup.Ini goes into <run>/<name>/, each subfolder X into
+# <run>/<name>X/. Files already in a run folder are kept.
 set -eu
 cd "$(dirname "$0")"
 if [ "${1:-}" = stop ]; then
@@ -34,6 +35,9 @@ instance() { # <name> <setup folder>
   [ -e "$run/$1/Setup.Ini" ] || sed "s/127.0.0.1,14330/127.0.0.1,$sqlport/" "$2/Setup.Ini" > "$run/$1/Setup.Ini"
   for d in "$2"/*/; do [ -d "$d" ] || continue; d=$(basename "$d"); mkdir -p "$run/$1$d"; cp -rn "$2/$d/." "$run/$1$d/"; done
   mkdir -p "$run/${1}Setup"; ln -sfn "${1}Setup" "$run/${1}setup"  # the code says Setup\ and setup\ (Dog.Ini): one folder
+  # 008 GetMarkServer reads ApplicationBase & "/Setup/ParaSetup.ini": the same folder, and (Mono here maps no case)
+  # the same file as ParaSetup.Ini
+  ln -sfn "../${1}Setup" "$run/$1/Setup"; ln -sfn ParaSetup.Ini "$run/${1}Setup/ParaSetup.ini"
   mkdir -p "$run/${1}Windows"  # %windir% (Microcode.Ini goes into %windir%\Microcode)
   (cd "$run/$1" && windir="$run/${1}Windows" exec mono-service --no-daemon -l:"$run/$1.lock" MWCFhostService.exe > "$run/$1.out" 2>&1) &
   echo $! > "$run/$1.pid"

@@ -386,8 +386,8 @@ Public Class WcfServiceTests
         Assert.Matches("^\d{4}-\d{2}-\d{2},\d{2}:\d{2}:\d{2}$", Call_(Function(c) c.getServerDateTime("", "0001", "01", "", "")))
     End Sub
 
-    ' Upstream outage: with head office down a store's call fails; the same thread then opens a local database
-    ' and, once head office is up (this service), a new connection (J08's getServerDateTime, as tmrheart calls it).
+    ' Upstream outage: with head office down a store's call fails; the same thread (calls into the store's AppDomain
+    ' run on it) then opens a local database and, once head office is up (this service), a new connection.
     <Fact>
     Public Sub UpstreamOutageLeavesTheThreadWorking()
         Dim oPort As New TcpListener(IPAddress.Loopback, 0)
@@ -399,33 +399,78 @@ Public Class WcfServiceTests
         File.WriteAllText(sDir & "Setup.Ini", "[wcf]" & vbLf & "WcfMode=LOCAL" & vbLf & "Dbtype=Sqlite" & vbLf & "ServerIp=127.0.0.1" & vbLf & "WcfInstance=WcfCods" & vbLf & "WcfPort=" & nDown & vbLf)
         Dim oDomain As AppDomain = AppDomain.CreateDomain("Outage", Nothing, New AppDomainSetup With {.ApplicationBase = sDir})
         Try
-            Dim oRun As OutageRun = CType(oDomain.CreateInstanceFromAndUnwrap(GetType(OutageRun).Assembly.Location, GetType(OutageRun).FullName), OutageRun)
-            Assert.Equal("down: none, local: ok, up: connected", oRun.Run(sDir & "Setup.Ini", New Uri(F.Uri).Port))
+            Dim oRun As StoreRun = CType(oDomain.CreateInstanceFromAndUnwrap(GetType(StoreRun).Assembly.Location, GetType(StoreRun).FullName), StoreRun)
+            Assert.Null(oRun.ServerTime(sDir & "Setup.Ini"))
+            Assert.True(oRun.LocalDb())
+            MicrocodeShared.MicrocodeStrIoClass.GetS.WIni(sDir & "Setup.Ini", "wcf", "WcfPort", New Uri(F.Uri).Port)
+            Assert.NotNull(oRun.ServerTime(sDir & "Setup.Ini"))
         Finally
             AppDomain.Unload(oDomain)
         End Try
         Directory.Delete(sDir, True)
     End Sub
+
+    ' J29: a store with [wcf] GetServerFromInternet=Y finds head office (this service) through the market-server
+    ' stand-in that build.sh starts on 127.0.0.1:18080 (data file MARKET_DATA), as 001's tmrheart asks the time.
+    <Fact>
+    Public Sub J29_MarketServerDiscovery()
+        Using oCon As New System.Data.SQLite.SQLiteConnection("Data Source=" & Environment.GetEnvironmentVariable("MARKET_DATA")),
+              oCmd As New System.Data.SQLite.SQLiteCommand("insert into market1 (marketid, Servermc, Ip, port, Chgdate) values (@m, @s, @i, @p, @c)", oCon)
+            oCon.Open()
+            oCmd.Parameters.AddWithValue("@m", "M1")
+            oCmd.Parameters.AddWithValue("@s", "HeadOffice")
+            oCmd.Parameters.AddWithValue("@i", DSClass.CdkeyV2("127.0.0.1", "K29"))
+            oCmd.Parameters.AddWithValue("@p", New Uri(F.Uri).Port.ToString)
+            oCmd.Parameters.AddWithValue("@c", "2024-05-01 10:00:00")
+            oCmd.ExecuteNonQuery()
+        End Using
+        For Each sMarket As String In New String() {"M1", "M9"}
+            Dim sDir As String = F.RunDir & "store" & sMarket & "/"
+            Directory.CreateDirectory(sDir & "Setup")
+            File.WriteAllText(sDir & "Setup.Ini", "[wcf]" & vbLf & "WcfMode=LOCAL" & vbLf & "No1=0001" & vbLf & "ServerIp=127.0.0.1" & vbLf &
+                              "WcfPort=" & New Uri(F.Uri).Port & vbLf & "WcfInstance=WcfCods" & vbLf & "en=K29" & vbLf &
+                              "GetServerFromInternet=Y" & vbLf & "P_MarketId=" & sMarket & vbLf)
+            File.WriteAllText(sDir & "Setup/ParaSetup.ini", "[My]" & vbLf & "GetWeb=http://127.0.0.1:18080/getipserver.aspx" & vbLf)
+            Dim oDomain As AppDomain = AppDomain.CreateDomain("J29", Nothing, New AppDomainSetup With {.ApplicationBase = sDir})
+            Dim sTime As String
+            Try
+                Dim oRun As StoreRun = CType(oDomain.CreateInstanceFromAndUnwrap(GetType(StoreRun).Assembly.Location, GetType(StoreRun).FullName), StoreRun)
+                sTime = oRun.ServerTime(sDir & "Setup.Ini")
+            Finally
+                AppDomain.Unload(oDomain)
+            End Try
+            Dim sRemote As String = MicrocodeShared.MicrocodeStrIoClass.GetS.RIni(sDir & "Setup.Ini", "wcf", "RemoteServer", "")
+            If sMarket = "M1" Then
+                Assert.NotNull(sTime)
+                Assert.Equal(F.Uri, sRemote)
+            Else
+                Assert.Null(sTime)
+                Assert.Equal("", sRemote)
+            End If
+        Next
+    End Sub
 End Class
 
-''' <summary>A store's AccWcfData (as 001's timers make it) and its local database, on one thread.</summary>
-Public Class OutageRun
+''' <summary>A store's AccWcfData as 001 makes it for tmrheart (getServerDateTime), and its local database, in the store's AppDomain.</summary>
+Public Class StoreRun
     Inherits MarshalByRefObject
 
-    Public Function Run(ByVal sSetupFile As String, ByVal nUpPort As Integer) As String
-        Dim oAcc As New GetWcfDataSet.AccWcfData(sSetupFile, GetWcfDataSet.AccWcfData.SendMode.FromServer)
-        Dim sDown As String = If(oAcc.getServerDateTime(), "none")
-        oAcc.Dispose()
+    Public Function ServerTime(ByVal sSetupFile As String) As String
+        Dim oAcc As New GetWcfDataSet.AccWcfData(sSetupFile)
+        Try
+            Return oAcc.getServerDateTime
+        Finally
+            oAcc.CloseClient()
+        End Try
+    End Function
+
+    ''' <summary>Opens the store's local database (Data\AccData.Mdb) and writes to it.</summary>
+    Public Function LocalDb() As Boolean
         Dim oDb As New DbFactory.DbFactory(DbFactory.DbFactory.DbType.Sqlite)
         oDb.Path = AppDomain.CurrentDomain.SetupInformation.ApplicationBase & "Data\"
         oDb.DbName = "AccData.Mdb"
         oDb.CreateDB()
-        Dim sLocal As String = If(oDb.RunSqlIud("create table t (a int)"), "ok", "failed")
+        LocalDb = oDb.RunSqlIud("create table t (a int)")
         oDb.Close()
-        MicrocodeShared.MicrocodeStrIoClass.GetS.WIni(sSetupFile, "wcf", "WcfPort", nUpPort)
-        oAcc = New GetWcfDataSet.AccWcfData(sSetupFile, GetWcfDataSet.AccWcfData.SendMode.FromServer)
-        Dim sUp As String = If(oAcc.getServerDateTime() Is Nothing, "failed", "connected")
-        oAcc.Dispose()
-        Return "down: " & sDown & ", local: " & sLocal & ", up: " & sUp
     End Function
 End Class
