@@ -26,10 +26,11 @@ Public Class ProgramInstance
         Return CType(GetField("myCods"), ServiceHost).State = CommunicationState.Opened
     End Function
 
-    ''' <summary>The timers stopped and the host aborted, as before the process ends.</summary>
+    ''' <summary>The timers stopped and the host closed (Close, not Abort: Mono's Abort returns before the listener
+    ''' loop ends, which then sets a wait handle already closed, an ObjectDisposedException that ends the process).</summary>
     Public Sub [Stop]()
         CallPrivate("OnStop")
-        CType(GetField("myCods"), ServiceHost).Abort()
+        CType(GetField("myCods"), ServiceHost).Close()
     End Sub
 
     Public Sub Tick(ByVal sHandler As String)
@@ -58,7 +59,6 @@ Public Class ProgramFixture
     Public ReadOnly HoDb As String = "server=127.0.0.1,14330;database=prog001ho_" & DateTime.Now.Ticks & ";uid=sa;pwd=sa"
     Public ReadOnly StorePort As Integer = FreePort()
     Public Ho, Store As ProgramInstance
-    Private ReadOnly lDomains As New List(Of AppDomain)
 
     Public Sub New()
         Dim sRepo As String = AppDomain.CurrentDomain.BaseDirectory
@@ -107,7 +107,6 @@ Public Class ProgramFixture
         Next
         GetS.WIni(sDir & "/Setup.Ini", "Mydb", "ConnectionString", sDb)
         Dim oDomain As AppDomain = AppDomain.CreateDomain(sName, Nothing, New AppDomainSetup With {.ApplicationBase = sDir})
-        lDomains.Add(oDomain)
         Return CType(oDomain.CreateInstanceAndUnwrap(GetType(ProgramInstance).Assembly.FullName, GetType(ProgramInstance).FullName), ProgramInstance)
     End Function
 
@@ -163,11 +162,10 @@ Public Class ProgramFixture
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        ' the domains stay loaded until the process ends: Mono can go on running a host's listener loop in an
+        ' unloaded domain and crash (SIGSEGV in ListenerLoopManager.Loop)
         Store.Stop()
         Ho.Stop()
-        For Each oDomain As AppDomain In lDomains
-            AppDomain.Unload(oDomain)
-        Next
         Try
             Directory.Delete(Run, True)
         Catch ex As Exception

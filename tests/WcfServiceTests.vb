@@ -24,8 +24,10 @@ Public Class WcfCodsHost
         oHost.Open()
     End Sub
 
+    ''' <summary>Close, not Abort: Mono's Abort returns before the listener loop ends, which then sets a wait handle
+    ''' already closed (an ObjectDisposedException that ends the process).</summary>
     Public Sub Close()
-        oHost.Abort()
+        oHost.Close()
     End Sub
 End Class
 
@@ -37,6 +39,10 @@ Public Class WcfServiceFixture
     Public ReadOnly Uri As String
     Private ReadOnly oDomain As AppDomain
     Private ReadOnly oHost As WcfCodsHost
+    ''' <summary>The POS client the tests call through, opened once: Mono's net.tcp listener loses a connection it accepts
+    ''' while it closes another (AcceptTcpClient reads the remote address of the closing channel's disposed socket and
+    ''' throws); that POS then waits for ever, or gets "Connection reset by peer" when the lost socket is finalized.</summary>
+    Public Pos As WcfProxy.Service1Client
 
     <Runtime.InteropServices.DllImport("libc")>
     Private Shared Function symlink(ByVal sTarget As String, ByVal sLink As String) As Integer
@@ -125,9 +131,11 @@ Public Class WcfServiceFixture
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        ' the domain stays loaded until the process ends: Mono can go on running the host's listener loop in an
+        ' unloaded domain and crash (SIGSEGV in ListenerLoopManager.Loop)
         Try
+            If Pos IsNot Nothing Then Pos.Abort()
             oHost.Close()
-            AppDomain.Unload(oDomain)
         Catch ex As Exception
         End Try
         Try
@@ -147,13 +155,11 @@ Public Class WcfServiceTests
     End Sub
 
     Private Function Call_(Of T)(ByVal oCall As Func(Of WcfProxy.Service1Client, T)) As T
-        Dim oClient As WcfProxy.Service1Client = F.Client()
-        Try
-            Opened(oClient)
-            Return oCall(oClient)
-        Finally
-            oClient.Abort()
-        End Try
+        If F.Pos Is Nothing Then
+            F.Pos = F.Client()
+            Opened(F.Pos)
+        End If
+        Return oCall(F.Pos)
     End Function
 
     ''' <summary>Opens a POS client as on Windows: Mono's channel factory leaves a transaction of its own on the thread
