@@ -45,7 +45,6 @@ Public Class ProgramInstance
     Public Function GetField(ByVal sName As String) As Object
         Return GetType(MWCFhostService.MWCFhostService).GetField(sName, F).GetValue(oSvc)
     End Function
-
 End Class
 
 ''' <summary>
@@ -114,7 +113,7 @@ Public Class ProgramFixture
     Private Shared Function symlink(ByVal sTarget As String, ByVal sLink As String) As Integer
     End Function
 
-    Private Shared Function FreePort() As Integer
+    Friend Shared Function FreePort() As Integer
         Dim oPort As New TcpListener(IPAddress.Loopback, 0)
         oPort.Start()
         FreePort = CType(oPort.LocalEndpoint, IPEndPoint).Port

@@ -1,6 +1,4 @@
 Imports System.IO
-Imports System.Net
-Imports System.Net.Sockets
 Imports System.ServiceModel
 Imports System.Data.SqlClient
 Imports Xunit
@@ -70,10 +68,7 @@ Public Class WcfServiceFixture
     Public Sub New()
         RunDir = Path.Combine(Path.GetTempPath(), "wcf002_" & Guid.NewGuid.ToString("N")) & "/"
         Directory.CreateDirectory(RunDir)
-        Dim oPort As New TcpListener(IPAddress.Loopback, 0)
-        oPort.Start()
-        Dim nPort As Integer = CType(oPort.LocalEndpoint, IPEndPoint).Port
-        oPort.Stop()
+        Dim nPort As Integer = ProgramFixture.FreePort()
         Uri = "net.tcp://127.0.0.1:" & nPort & "/WcfCods"
         ConnStr = "server=127.0.0.1,14330;database=wcf002_" & DateTime.Now.Ticks & ";uid=sa;pwd=sa"
         ' Upstream of the LANEND relay is this same service, answering as head office (Gateway=END).
@@ -396,10 +391,7 @@ Public Class WcfServiceTests
     ' run on it) then opens a local database and, once head office is up (this service), a new connection.
     <Fact>
     Public Sub UpstreamOutageLeavesTheThreadWorking()
-        Dim oPort As New TcpListener(IPAddress.Loopback, 0)
-        oPort.Start()
-        Dim nDown As Integer = CType(oPort.LocalEndpoint, IPEndPoint).Port
-        oPort.Stop()
+        Dim nDown As Integer = ProgramFixture.FreePort()
         Dim sDir As String = Path.Combine(Path.GetTempPath(), "outage_" & Guid.NewGuid.ToString("N")) & "/"
         Directory.CreateDirectory(sDir & "Data")
         File.WriteAllText(sDir & "Setup.Ini", "[wcf]" & vbLf & "WcfMode=LOCAL" & vbLf & "Dbtype=Sqlite" & vbLf & "ServerIp=127.0.0.1" & vbLf & "WcfInstance=WcfCods" & vbLf & "WcfPort=" & nDown & vbLf)
