@@ -117,8 +117,8 @@ Public Class DbHelper
                 addNewRow.Item("clustered") = "N"
                 addNewRow.Item("unique") = "N"
                 addNewRow.Item("primary") = "N"
-                If sStatus.Contains("CLUSTERED,") Then addNewRow.Item("CLUSTERED") = "Y"
-                If sStatus.Contains("UNIQUE,") Then addNewRow.Item("UNIQUE") = "Y"
+                If sStatus.StartsWith("CLUSTERED") Then addNewRow.Item("CLUSTERED") = "Y"
+                If sStatus.Contains("UNIQUE") Then addNewRow.Item("UNIQUE") = "Y"
                 If sStatus.Contains("PRIMARY KEY") Then addNewRow.Item("PRIMARY") = "Y"
                 dFillTable.Rows.Add(addNewRow)
             Loop
@@ -805,6 +805,7 @@ Public Class DbHelper
                 Else
                     aList.Add(True)
                 End If
+                dRead.Close()
             Next
             Return aList
         Catch ex As Exception
@@ -847,8 +848,8 @@ Public Class DbHelper
             For Each sSelect In sSql.Split(";")
                 If Not sSelect Is Nothing And Not sSelect = "" Then
                     dAdapter.SelectCommand.CommandText = sSelect
-                    If dTab Is Nothing Then
-                        dTab.Dispose()
+                    If Not dTab Is Nothing Then
+                        dTab = New DataTable
                     End If
                     dAdapter.Fill(dTab)
                     If dTab.Rows.Count <= 0 Then
@@ -989,6 +990,7 @@ Public Class DbHelper
             End If
             dAdapter.Dispose()
         Catch ex As Exception
+            Acctools.WriteFile(ex.Message, "APP")
             Return Nothing
         Finally
             If Not Mydb Is Nothing Then Mydb.CloseDBConnection()
@@ -1056,6 +1058,7 @@ Public Class DbHelper
             End If
             Return dSet
         Catch ex As Exception
+            Acctools.WriteFile("GetDataSet(DB):" & vbCrLf & ex.Message, "APP")
             Return Nothing
         Finally
             If Not dAdapter Is Nothing Then dAdapter.Dispose()
