@@ -258,6 +258,11 @@ Public Class WcfServiceTests
         F.WriteRunFile("Setup\0017_StruSetup.Ini", "[Ver]" & vbLf & "Ver=1" & vbLf)
         Dim oSet As DataSet = DSClass.UnZipDataSet(Call_(Function(c) c.GetDataAccessVer("", "1,POS", "SC", "0017", "01", "PART", "2024-01-01", "00:00:00", "1", "1", "")))
         Assert.Equal("P17", oSet.Tables("D_zsp0").Rows(0)("spno"))
+        ' a full download, with the structure of the tables the Tables line lists: the data keeps its select's name
+        F.WriteRunFile("Setup\0017_ParaSetup.Ini", "[Ver]" & vbLf & "Ver=1" & vbLf & "[SC_DB]" & vbLf &
+                       "Stable0=S=select spno,longmc,lsj from zsp0 where no1='@No1';T=zsp0" & vbLf & "Tables=sc0" & vbLf)
+        oSet = DSClass.UnZipDataSet(Call_(Function(c) c.GetDataAccessVer("", "1,POS", "SC", "0017", "01", "ALL", "2024-01-01", "00:00:00", "1", "1", "")))
+        Assert.Equal("P17", oSet.Tables("D_zsp0").Rows(0)("spno"))
     End Sub
 
     ' J18: a POS uploads a sale; it is stored and the POS gets back the delete that clears it locally.
@@ -274,6 +279,10 @@ Public Class WcfServiceTests
         Dim oRet As DataSet = DSClass.UnZipDataSet(Call_(Function(c) c.AcceptXs(DSClass.ZipDataSet(oSale), "1,POS", "SC", "0018", "01", "")))
         Assert.Equal("delete from Xs  Where sc='0018' and ny='2024-01-01' and onlyid='ONLY18'", oRet.Tables("ReturnTab").Rows(0)("RunSql"))
         Assert.Equal(2D, CDec(F.Scalar("SELECT sl FROM Xs WHERE onlyid = 'ONLY18'")))
+        ' an item code with a quote is stored as it is
+        oXs.Rows(0)("onlyid") = "ONLY18B" : oXs.Rows(0)("spno") = "O'18"
+        Call_(Function(c) c.AcceptXs(DSClass.ZipDataSet(oSale), "1,POS", "SC", "0018", "01", ""))
+        Assert.Equal("O'18", F.Scalar("SELECT spno FROM Xs WHERE onlyid = 'ONLY18B'"))
     End Sub
 
     ' J19: a POS checks for a new version and downloads the package in chunks.

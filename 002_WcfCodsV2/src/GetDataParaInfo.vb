@@ -737,7 +737,9 @@ Public Class GetDataParaInfo
             AllTableNames = AllTableNames.Substring(0, AllTableNames.Length - 1)
         End If
 
+        Dim sSelectTableNames As String = AllTableNames
         GetAllTables()
+        AllTableNames = sSelectTableNames
         GetisNewVer()
     End Sub
 
@@ -1113,12 +1115,12 @@ Public Class GetDataParaInfo
         sInsert += "'{ifdel}','{ifdelyy}','{onlyid}','{chgdate}','{chgtime}','{chgmode}','{mid}','{serverdate}',"
         sInsert += "'{servertime}','{bindingmode}','{bindingstring}'"
         sInsert += ")"
-        sInsert = Acctools.ReplaceExp(sInsert, "{no1}", dXsRow("sc").ToString)
-        sInsert = Acctools.ReplaceExp(sInsert, "{ny}", dXsRow("ny").ToString)
+        sInsert = Acctools.ReplaceExp(sInsert, "{no1}", Replace(dXsRow("sc").ToString, "'", "''"))
+        sInsert = Acctools.ReplaceExp(sInsert, "{ny}", Replace(dXsRow("ny").ToString, "'", "''"))
         sInsert = Acctools.ReplaceExp(sInsert, "{sx}", "77")
-        sInsert = Acctools.ReplaceExp(sInsert, "{id}", dXsRow("cd").ToString)
-        sInsert = Acctools.ReplaceExp(sInsert, "{mc}", dXsRow("mc").ToString)
-        sInsert = Acctools.ReplaceExp(sInsert, "{xz}", dXsRow("dw").ToString)
+        sInsert = Acctools.ReplaceExp(sInsert, "{id}", Replace(dXsRow("cd").ToString, "'", "''"))
+        sInsert = Acctools.ReplaceExp(sInsert, "{mc}", Replace(dXsRow("mc").ToString, "'", "''"))
+        sInsert = Acctools.ReplaceExp(sInsert, "{xz}", Replace(dXsRow("dw").ToString, "'", "''"))
         sBcje = Val(dXsRow("dssl").ToString)
 
         sInsert = Acctools.ReplaceExp(sInsert, "{syje}", sBcje.ToString)
@@ -1126,9 +1128,9 @@ Public Class GetDataParaInfo
         sInsert = Acctools.ReplaceExp(sInsert, "{bcje}", sBcje.ToString)
         sBcje = Val(dXsRow("xsje").ToString) + Val(dXsRow("dssl").ToString)
         sInsert = Acctools.ReplaceExp(sInsert, "{bchje}", sBcje.ToString)
-        sInsert = Acctools.ReplaceExp(sInsert, "{ctime}", dXsRow("ctime").ToString)
-        sInsert = Acctools.ReplaceExp(sInsert, "{blr}", dXsRow("jqh").ToString)
-        sInsert = Acctools.ReplaceExp(sInsert, "{czy}", dXsRow("sky").ToString)
+        sInsert = Acctools.ReplaceExp(sInsert, "{ctime}", Replace(dXsRow("ctime").ToString, "'", "''"))
+        sInsert = Acctools.ReplaceExp(sInsert, "{blr}", Replace(dXsRow("jqh").ToString, "'", "''"))
+        sInsert = Acctools.ReplaceExp(sInsert, "{czy}", Replace(dXsRow("sky").ToString, "'", "''"))
 
         sInsert = Acctools.ReplaceExp(sInsert, "{cs}", "79")
         sInsert = Acctools.ReplaceExp(sInsert, "{ifdel}", "N")
@@ -1136,15 +1138,15 @@ Public Class GetDataParaInfo
         sInsert = Acctools.ReplaceExp(sInsert, "{servertime}", sNowtime)
         sInsert = Acctools.ReplaceExp(sInsert, "{ifdelyy}", "门店IC卡充值")
 
-        sInsert = Acctools.ReplaceExp(sInsert, "{onlyid}", dXsRow("onlyid").ToString)
-        sInsert = Acctools.ReplaceExp(sInsert, "{chgdate}", dXsRow("chgdate").ToString)
-        sInsert = Acctools.ReplaceExp(sInsert, "{chgtime}", dXsRow("chgtime").ToString)
-        sInsert = Acctools.ReplaceExp(sInsert, "{chgmode}", dXsRow("chgmode").ToString)
-        sInsert = Acctools.ReplaceExp(sInsert, "{mid}", dXsRow("longmc").ToString)
+        sInsert = Acctools.ReplaceExp(sInsert, "{onlyid}", Replace(dXsRow("onlyid").ToString, "'", "''"))
+        sInsert = Acctools.ReplaceExp(sInsert, "{chgdate}", Replace(dXsRow("chgdate").ToString, "'", "''"))
+        sInsert = Acctools.ReplaceExp(sInsert, "{chgtime}", Replace(dXsRow("chgtime").ToString, "'", "''"))
+        sInsert = Acctools.ReplaceExp(sInsert, "{chgmode}", Replace(dXsRow("chgmode").ToString, "'", "''"))
+        sInsert = Acctools.ReplaceExp(sInsert, "{mid}", Replace(dXsRow("longmc").ToString, "'", "''"))
         sInsert = Acctools.ReplaceExp(sInsert, "{bindingmode}", "XS")
-        sInsert = Acctools.ReplaceExp(sInsert, "{bindingstring}", dXsRow("ny").ToString + ";" + dXsRow("onlyid").ToString)
+        sInsert = Acctools.ReplaceExp(sInsert, "{bindingstring}", Replace(dXsRow("ny").ToString, "'", "''") + ";" + Replace(dXsRow("onlyid").ToString, "'", "''"))
 
-        dNewRow("sqlcheck") = "select top 1 'Y' from bccard where ny='" + dXsRow("ny").ToString + "' and id='" + dXsRow("cd").ToString + "' and onlyid='" + dXsRow("onlyid").ToString + "'"
+        dNewRow("sqlcheck") = "select top 1 'Y' from bccard where ny='" + Replace(dXsRow("ny").ToString, "'", "''") + "' and id='" + Replace(dXsRow("cd").ToString, "'", "''") + "' and onlyid='" + Replace(dXsRow("onlyid").ToString, "'", "''") + "'"
         dNewRow("SqlHaveRun") = ""
         dNewRow("SqlNoHaveRun") = sInsert
 
@@ -1157,10 +1159,10 @@ Public Class GetDataParaInfo
         sNowtime = Format(Date.Now, "HH:mm:ss")
         sInsert = "insert into skyworktime(ny,ctime,sc,jqh,sky,skymc,chgdate,chgtime,chgmode,onlyid,note,serverdate,servertime) values "
         sInsert += " ('{0}','{1}','{2}','{3}','{4}','{5}','{6}','{7}','{8}','{9}','{10}','{11}','{12}')"
-        sInsert = String.Format(sInsert, {dXsRow("ny").ToString, dXsRow("ctime").ToString, dXsRow("sc").ToString, dXsRow("jqh"), dXsRow("sky").ToString, _
-                                     dXsRow("mc").ToString, dXsRow("chgdate").ToString, dXsRow("chgtime").ToString, "K", dXsRow("onlyid").ToString, _
-                                     dXsRow("longmc").ToString, sSameDay, sNowtime})
-        dNewRow("sqlcheck") = "select top 1 'Y' from skyworktime where ny='" + dXsRow("ny").ToString + "' and onlyid='" + dXsRow("onlyid").ToString + "'"
+        sInsert = String.Format(sInsert, {Replace(dXsRow("ny").ToString, "'", "''"), Replace(dXsRow("ctime").ToString, "'", "''"), Replace(dXsRow("sc").ToString, "'", "''"), Replace(dXsRow("jqh").ToString, "'", "''"), Replace(dXsRow("sky").ToString, "'", "''"), _
+                                     Replace(dXsRow("mc").ToString, "'", "''"), Replace(dXsRow("chgdate").ToString, "'", "''"), Replace(dXsRow("chgtime").ToString, "'", "''"), "K", Replace(dXsRow("onlyid").ToString, "'", "''"), _
+                                     Replace(dXsRow("longmc").ToString, "'", "''"), sSameDay, sNowtime})
+        dNewRow("sqlcheck") = "select top 1 'Y' from skyworktime where ny='" + Replace(dXsRow("ny").ToString, "'", "''") + "' and onlyid='" + Replace(dXsRow("onlyid").ToString, "'", "''") + "'"
         dNewRow("SqlHaveRun") = ""
         dNewRow("SqlNoHaveRun") = sInsert
 
@@ -1171,10 +1173,10 @@ Public Class GetDataParaInfo
         Dim sInsert As String = ""
         sInsert = "insert into xsSkjEnd (xsny,xsonlyid,ctime,ask,askid,jqh,sky,chgdate,chgtime,onlyid) values "
         sInsert += " ('{0}','{1}','{2}','{3}','{4}','{5}','{6}','{7}','{8}','{9}')"
-        sInsert = String.Format(sInsert, {dXsRow("ny").ToString, dXsRow("onlyid").ToString, dXsRow("ctime").ToString, "S", dXsRow("sc").ToString, _
-                                     dXsRow("jqh").ToString, dXsRow("sky").ToString, dXsRow("chgdate").ToString, dXsRow("chgtime").ToString, _
-                                     dXsRow("onlyid").ToString})
-        dNewRow("sqlcheck") = "select top 1 'Y' from XsSkjEnd where xsny='" + dXsRow("ny").ToString + "' and xsonlyid='" + dXsRow("onlyid").ToString + "'"
+        sInsert = String.Format(sInsert, {Replace(dXsRow("ny").ToString, "'", "''"), Replace(dXsRow("onlyid").ToString, "'", "''"), Replace(dXsRow("ctime").ToString, "'", "''"), "S", Replace(dXsRow("sc").ToString, "'", "''"), _
+                                     Replace(dXsRow("jqh").ToString, "'", "''"), Replace(dXsRow("sky").ToString, "'", "''"), Replace(dXsRow("chgdate").ToString, "'", "''"), Replace(dXsRow("chgtime").ToString, "'", "''"), _
+                                     Replace(dXsRow("onlyid").ToString, "'", "''")})
+        dNewRow("sqlcheck") = "select top 1 'Y' from XsSkjEnd where xsny='" + Replace(dXsRow("ny").ToString, "'", "''") + "' and xsonlyid='" + Replace(dXsRow("onlyid").ToString, "'", "''") + "'"
         dNewRow("SqlHaveRun") = ""
         dNewRow("SqlNoHaveRun") = sInsert
 
@@ -1208,7 +1210,7 @@ Public Class GetDataParaInfo
             sColumnList += sColumn + ","
 
             If sDtpy = "V" Then
-                sValue = GetS.CVT(dRow(p))
+                sValue = Replace(GetS.CVT(dRow(p)), "'", "''")
 
 
                 If sValue = "CHGDATE" Or sValue = "@CHGDATE@" Or sValue = "@CHGDATE" Then
@@ -1256,7 +1258,7 @@ Public Class GetDataParaInfo
         Dim ss() As String = sUseList.Split(",")
         Dim s As String = tableSyncWhere
         For Each sList As String In ss
-            s = Acctools.ReplaceExp(s, "@" + sList, dRow(sList))
+            s = Acctools.ReplaceExp(s, "@" + sList, Replace(dRow(sList).ToString, "'", "''"))
 
         Next
         Return s
@@ -1288,6 +1290,11 @@ Public Class GetDataParaInfo
 
             End If
             Return Nothing
+        Finally
+            If dcods IsNot Nothing Then
+                dcods.Dispose()
+                dcods = Nothing
+            End If
         End Try
     End Function
 
@@ -1738,7 +1745,7 @@ Public Class GetDataParaInfo
             dataSet1 = CType(s2, DataSet)
             Return dataSet1
         Catch ex As Exception
-
+            Acctools.WriteFile("[UnZipSDataSet]Error:" & ex.Message, "APP")
 
             Return Nothing
         Finally
@@ -1797,11 +1804,14 @@ Public Class GetDataParaInfo
 
     End Function
     Public Function GetStruAndIndex(ByVal sStru_Or_Index As String) As DataSet
+        Dim sSelectTableNames As String = AllTableNames
         GetAllTables()
+        Dim sStruTableNames As String = AllTableNames
+        AllTableNames = sSelectTableNames
         If UCase(WcfMode) = "LANEND" Then
-            Return New DbHelper().GetTableStrusAndIndexs(AllTableNames, sStru_Or_Index)
+            Return New DbHelper().GetTableStrusAndIndexs(sStruTableNames, sStru_Or_Index)
         Else
-            Return GetTableStru_Index_FromAccess(AllTableNames)
+            Return GetTableStru_Index_FromAccess(sStruTableNames)
         End If
     End Function
     Private Function GetTableStru_Index_FromAccess(ByVal sTableNames As String) As DataSet
@@ -1851,9 +1861,9 @@ Public Class GetDataParaInfo
             sSearch = Acctools.ReplaceExp(sSearch, "<@DelPart>", sDelPart)
             sSearch = Acctools.ReplaceExp(sSearch, "<@Chgpart>", sChgPart)
         Else
-            sChg = " ChgDate+ChgTime>='" + LastNy + LastTime + "'"
-            sDelPart = "Ny+cTime>='" & LastNy + LastTime & "'"
-            sChgPart = "Ny+cTime>='" & LastNy + LastTime & "'"
+            sChg = " ChgDate+ChgTime>='" + Replace(LastNy + LastTime, "'", "''") + "'"
+            sDelPart = "Ny+cTime>='" & Replace(LastNy + LastTime, "'", "''") & "'"
+            sChgPart = "Ny+cTime>='" & Replace(LastNy + LastTime, "'", "''") & "'"
             sSearch = Acctools.ReplaceExp(sSearch, "<@Part>", sChg)
             sSearch = Acctools.ReplaceExp(sSearch, "<@DelPart>", sDelPart)
             sSearch = Acctools.ReplaceExp(sSearch, "<@ChgPart>", sChgPart)
