@@ -285,7 +285,7 @@ Partial Public Class WcfCods
 
         End If
         If allTime <= 3600 Then allTime = 172800
-        lastDate = DateTime.Parse(slastDate + " " + sLastTime)
+        If Not DateTime.TryParse(slastDate + " " + sLastTime, lastDate) Then Return "ALL"
 
         ts = sNowTime - lastDate
         If ts.TotalSeconds > allTime Then
@@ -322,6 +322,10 @@ Partial Public Class WcfCods
         mode = sMode
         mode = GetDataMode("FILE", sMode, sLastDate, sLastTime, dNowTime)
         sFileHead = "N_" + sMode + "_" + sWcfId + "_" + sBz + "_" + sNo1
+        If Not IsInsideAppBase(sPath) OrElse Not IsInsideAppBase(sPath + "\" + sFileHead + ".Xml") Then
+            dbMy.Dispose()
+            Return Nothing
+        End If
         If Not Directory.Exists(sPath) Then
             Directory.CreateDirectory(sPath)
         End If
