@@ -154,7 +154,7 @@ Namespace MyWcf
                 End If
                 If UCase(sMode) = "CS" Then
                     sUp = "update card set bzcs=bzcs+(" & nJe.ToString & "),sycs=sycs+(" & nJe.ToString & ") where id='" & sqlText(sId) & "'"
-                    nOldJe = CDec(Val(RunOneOne("select top 1 bzcs from card  where id='" & sqlText(sId) & "'", "N", dbHelper.Connection)))
+                    nOldJe = CDec(Val(RunOneOne("select top 1 sycs from card  where id='" & sqlText(sId) & "'", "N", dbHelper.Connection)))
                     sMode_VipBccard = "CS"
                     sMode_value = "Sycs"
                 End If
@@ -223,7 +223,7 @@ Namespace MyWcf
                         nYe = CDec(Val(RunOneOne("select top 1 syje from card  where id='" & sqlText(sId) & "'", "N", dbHelper.Connection)))
                     End If
                     If UCase(sMode) = "CS" Then
-                        nYe = CDec(Val(RunOneOne("select top 1 bzcs from card  where id='" & sqlText(sId) & "'", "N", dbHelper.Connection)))
+                        nYe = CDec(Val(RunOneOne("select top 1 sycs from card  where id='" & sqlText(sId) & "'", "N", dbHelper.Connection)))
                     End If
                     If UCase(sMode) = "JF" Then
                         nYe = CDec(Val(RunOneOne("select top 1 Jfds from card  where id='" & sqlText(sId) & "'", "N", dbHelper.Connection)))
