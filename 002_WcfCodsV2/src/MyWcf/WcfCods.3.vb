@@ -242,6 +242,9 @@ Partial Public Class WcfCods
             Try
                 sMySharedPatha = GetPathFromName(sMySharedPath, oByte.FileName, "SHARED", True, True)
                 sMyBackPatha = GetPathFromName(sMyBackPath, oByte.FileName, "BACK", True, True)
+                If sMySharedPatha = "" Then
+                    Throw New IOException("文件名：" & oByte.FileName & "错误！！")
+                End If
                 bXs = UnZipBytes(oByte.Bytes)   '解压
                 If Not bXs Is Nothing Then
 
@@ -296,7 +299,7 @@ Partial Public Class WcfCods
         Dim sCheckString As String = ""
         Dim sInsertString As String = ""
         ' All four sections are read before the connection opens. A reader that fails part way
-        ' returns the rows it got so far rather than throwing.
+        ' gives "N".
         Try
             XsInfoItems = GetxsItemsFromFile(sFile)
             XsfkInfoItems = GetxsFkItemsFromFile(sFile)
@@ -404,7 +407,7 @@ Partial Public Class WcfCods
             Return XsItems
         Catch ex As Exception
             WriteFile("GetXsItemsFromFile" & ex.Message)
-            Return XsItems
+            Throw
         End Try
     End Function
     ''' <summary>
@@ -430,7 +433,7 @@ Partial Public Class WcfCods
             Return XsItems
         Catch ex As Exception
             WriteFile("GetXjZkItemsFromFile" & ex.Message)
-            Return XsItems
+            Throw
         End Try
 
     End Function
@@ -458,7 +461,7 @@ Partial Public Class WcfCods
             Return XsFkItems
         Catch ex As Exception
             WriteFile("GetXsFkItemsFromFile" & ex.Message)
-            Return XsFkItems
+            Throw
         End Try
 
     End Function
@@ -486,7 +489,7 @@ Partial Public Class WcfCods
             Return XsStateItems
         Catch ex As Exception
             WriteFile("GetXsStateItemsFromFile" & ex.Message)
-            Return XsStateItems
+            Throw
         End Try
 
     End Function
@@ -511,7 +514,7 @@ Partial Public Class WcfCods
                 sMyBackPatha = GetPathFromName(sMyBackPath, oByte.FileName, "BACK", True, True)
                 ' Rejects a name that would resolve outside either folder, for example one
                 ' containing "..\".
-                If Not IsInFolder(sMySharedPatha, oByte.FileName) OrElse Not IsInFolder(sMyBackPatha, oByte.FileName) Then
+                If sMySharedPatha = "" OrElse sMyBackPatha = "" OrElse Not IsInFolder(sMySharedPatha, oByte.FileName) OrElse Not IsInFolder(sMyBackPatha, oByte.FileName) Then
                     Throw New IOException("文件名：" & oByte.FileName & "错误！！")
                 End If
                 ' A file already in the shared folder is not rewritten. The first copy received
