@@ -182,7 +182,12 @@ Partial Class WcfCods
             Dim n As Int32 = BitConverter.ToInt32(buffer, 0)
             ms.Position = 0
             ReDim buffer2(n - 1)
-            ds.Read(buffer2, 0, n)
+            Dim nRead As Int32 = 0
+            Do While nRead < n
+                Dim r As Int32 = ds.Read(buffer2, nRead, n - nRead)
+                If r = 0 Then Exit Do
+                nRead += r
+            Loop
             Return buffer2
         Catch ex As Exception
             WriteFile("解压压缩集错误!!" + ex.ToString, "APP")
