@@ -59,9 +59,9 @@ Namespace MyWcf
                     Return Encoding.Default.GetBytes("HV")
                 End If
 
-                InsertIntoSubTemp(dSubTable, sNo1, sSkj, sSky, sNy, sLsh, sonlyid, dCon.Connection)
                 sQt = "ERROR"
                 RunSql("BEGIN TRANSACTION", dCon.Connection)
+                InsertIntoSubTemp(dSubTable, sNo1, sSkj, sSky, sNy, sLsh, sonlyid, dCon.Connection)
                 subVip(dSubTable, dCon.Connection, sonlyid, sNo1, sSkj, sSky, sLsh)
 
                 If dSubTable.Rows.Count > 0 Then
@@ -277,7 +277,9 @@ Namespace MyWcf
             For Each sItem As String In lstPiaoList
                 sPid = sItem.Split(",")(0)
                 sId = sItem.Split(",")(1)
-                Vip_Sub_PQ(sPid, sId, sSc, sskj, sSky, sLsh, dCon)
+                If Vip_Sub_PQ(sPid, sId, sSc, sskj, sSky, sLsh, dCon) <> "OK" Then
+                    Throw New Exception("Vip_Sub_PQ ERR: " & sPid & "," & sId)
+                End If
 
             Next
             For i = dRows.Length - 1 To 0 Step -1
@@ -400,6 +402,7 @@ Namespace MyWcf
                 sSQL1 = ReplaceExp(sSQL1, "@Lsh@", EscapeSqlLiteral(sLsh))
                 sSQL1 = ReplaceExp(sSQL1, "@Jqh@", EscapeSqlLiteral(sSkj))
                 sSQL1 = ReplaceExp(sSQL1, "@sky@", EscapeSqlLiteral(sSky))
+                sSQL1 = ReplaceExp(sSQL1, "@note@", "")
                 RunSql(sSQL1, dCon)
             Next
         End Sub
