@@ -209,6 +209,10 @@ Public Class WcfServiceTests
         Dim sRet As String = Call_(Function(c) c.VipSubJfDh("", "0001", "01", "0007", "2024-01-01", "ONLY13", New Byte() {}, DSClass.ZipDataTable(oSub)))
         Assert.Equal("OK", sRet)
         Assert.Equal(50D, CDec(F.Scalar("SELECT usejf FROM vipjfdh WHERE vipid = 'V13' AND onlyid = 'ONLY13'")))
+        ' too few points left: refused, and the database is free for the next write
+        oSub.Rows(0)("usejf") = 80D
+        Assert.StartsWith("剩余积分不足", Call_(Function(c) c.VipSubJfDh("", "0001", "01", "0007", "2024-01-01", "ONLY13B", New Byte() {}, DSClass.ZipDataTable(oSub))))
+        F.Sql("UPDATE card SET mc = 'Li' WHERE id = 'V13'")
     End Sub
 
     ' J14: a times-card consumption takes the count off the card and answers the card's counts before and after.

@@ -348,9 +348,11 @@ Namespace MyWcf
 
     dVip = Me.GetDataTable("SELECT id,mid,mc,bzje,syje,jfds,bzcs,sycs,tje,tjf FROM card where id='" & Replace(sVipId, "'", "''") & "'", db.Connection)
     If dVip Is Nothing Then
+     Me.RunSql("ROLLBACK", db.Connection)
      Return "没有发现这个会员信息!!Nothing"
     End If
     If dVip.Rows.Count <= 0 Then
+     Me.RunSql("ROLLBACK", db.Connection)
      Return "没有发现这个会员信息!!RowCount"
     End If
 
@@ -361,6 +363,7 @@ Namespace MyWcf
     Next
     cTmpJf = IIf(IsDBNull(dVip.Rows.Item(0).Item("jfds")), 0, dVip.Rows.Item(0).Item("jfds"))
     If cTmpJf < cJfAll Then
+     Me.RunSql("ROLLBACK", db.Connection)
      Return "剩余积分不足!请查询剩余积分数,如有疑问请致电公司!!"
     End If
 
