@@ -137,7 +137,8 @@ Namespace MyWcf
                         ifor = ifor + 1
                         If (Not (mSql Is Nothing)) And (mSql <> "") Then
                             dCmd.CommandText = mSql
-                            sValue = dCmd.ExecuteScalar
+                            Dim oValue As Object = dCmd.ExecuteScalar
+                            sValue = If(IsDBNull(oValue), Nothing, oValue)
                             If sMode = "V" Then
                                 If IsDBNull(sValue) Then
                                     sValue = ""
@@ -294,7 +295,7 @@ Namespace MyWcf
                 sTime1 = MicrocodeStrIoClass.GetS.CVT(dYwRow("time1"))
                 sTime2 = MicrocodeStrIoClass.GetS.CVT(dYwRow("time2"))
                 If (sDateNow >= sNy1) And (sDateNow <= sNy2) Then
-                    If (sTimeNow < sTime1) And (sTimeNow > sTime2) Then
+                    If ((sTime1 <= sTime2) And ((sTimeNow < sTime1) Or (sTimeNow > sTime2))) Or ((sTime1 > sTime2) And (sTimeNow < sTime1) And (sTimeNow > sTime2)) Then
                         dYwListsTab.Rows.Remove(dYwRow)
                     End If
                 Else
