@@ -38,14 +38,14 @@ Namespace MyWcf
             WriteFile("---------------------------------------------------------------", "APP")
             WriteFile("[服务端开始,为了扩展需要,为这些参数产生类信息]", "APP")
             Dim oSendPara As GetDataParaInfo = MakeSendParaInfo("LanEnd", sWcfInfo, sBz, sSc, sSkj, sMode, sLastNy, sLastTime, sParaVer, sStructureVer, sGateway)
+            If oSendPara Is Nothing Then
+                WriteFile("初始化参数失败!", "APP")
+                Return Encoding.Default.GetBytes("T")
+            End If
             If UCase(sGateway) = "LANEND" Then
                 WriteFile("[Lanend 进行跳跃式连接]", "APP")
                 bReturnDataSet = oSendPara.LanEndGetDataFromDream2("LanEnd", sWcfInfo, sBz, sSc, sSkj, sMode, sLastNy, sLastTime, sParaVer, sStructureVer, sGateway)
                 Return bReturnDataSet
-            End If
-            If oSendPara Is Nothing Then
-                WriteFile("初始化参数失败!", "APP")
-                Return Encoding.Default.GetBytes("T")
             End If
             Dim sCanGxIniFile As String = System.AppDomain.CurrentDomain.SetupInformation.ApplicationBase & "setup\canGx.Ini"
             If checkCanGxOrXs("GX", sSc, sCanGxIniFile) = False Then '服务器阻止更新
@@ -175,6 +175,11 @@ Namespace MyWcf
             Dim myguid As Guid = System.Guid.NewGuid()
             Dim sid As String = myguid.ToString
             iMaxBytes = Val(MicrocodeShared.MicrocodeStrIoClass.GetS.RIni(oSendPara.SetupFile, "Rar", "useRarSize", "102400"))
+            Dim sGxRoot As String = Path.GetFullPath(System.AppDomain.CurrentDomain.SetupInformation.ApplicationBase & "Gx\")
+            If Path.GetFullPath(sGxDir).StartsWith(sGxRoot, StringComparison.OrdinalIgnoreCase) = False Then
+                WriteFile("MakeRarDset 目录无效:" & sGxDir, "APP")
+                Return dReturnDataSet
+            End If
             If My.Computer.FileSystem.DirectoryExists(sGxDir) = False Then
                 My.Computer.FileSystem.CreateDirectory(sGxDir)
             End If
@@ -277,6 +282,10 @@ Namespace MyWcf
             Dim sFrom As String = ""
             Dim bReturnDataSet() As Byte = Nothing
             Dim oSendPara As GetDataParaInfo = MakeSendParaInfo("LanEnd", sWcfInfo, sBz, sSc, sSkj, "", "", "", "", "", sGateway)
+            If oSendPara Is Nothing Then
+                WriteFile("初始化参数失败!", "APP")
+                Return Encoding.Default.GetBytes("T")
+            End If
             If UCase(sGateway) = "LANEND" Then
 
                 If sWcfInfo.Split(",").Length <= 2 Then
