@@ -157,7 +157,7 @@ Module Tools
                         Case "OUTPUT", "OUT", "O"
                             oneFactor.Direction = ParameterDirection.Output
 
-                        Case "IN_OUT", "INOUT", "INPUTOUTPPUT", "IO"
+                        Case "IN_OUT", "INOUT", "INPUTOUTPUT", "INPUTOUTPPUT", "IO"
                             oneFactor.Direction = ParameterDirection.InputOutput
 
                         Case "RETURN", "RETURNVALUE", "VALUE"
@@ -396,14 +396,17 @@ Module Tools
 
         ' Nothing here catches errors, so network and HTTP failures propagate to the caller.
         Dim response As HttpWebResponse = DirectCast(request.GetResponse(), HttpWebResponse)
-
-        Console.WriteLine(response.StatusDescription)
-        newStream = response.GetResponseStream()
-        Dim Reader As New StreamReader(newStream, System.Text.Encoding.UTF8)
-        Dim s As String = Reader.ReadToEnd()
-        Reader.Close()
-        newStream.Close()
-        response.Close()
+        Dim s As String
+        Try
+            Console.WriteLine(response.StatusDescription)
+            newStream = response.GetResponseStream()
+            Dim Reader As New StreamReader(newStream, System.Text.Encoding.UTF8)
+            s = Reader.ReadToEnd()
+            Reader.Close()
+            newStream.Close()
+        Finally
+            response.Close()
+        End Try
 
         Return s
 
@@ -437,7 +440,7 @@ Module Tools
         Dim rmdc As New System.Random
         For i = 1 To nLen
 
-            nrev = rmdc.Next(0, offv.Length - 1)
+            nrev = rmdc.Next(0, offv.Length)
 
             If nSpliteLen > 0 Then
                 ' A dash is added before every group after the first, and dashes are not counted
@@ -447,7 +450,7 @@ Module Tools
                     owv = owv + "-"
                 End If
             End If
-            owv = owv & offv.Substring(nrev + 1, 1)
+            owv = owv & offv.Substring(nrev, 1)
 
         Next
         Return owv
