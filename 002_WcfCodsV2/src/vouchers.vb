@@ -101,7 +101,14 @@ Public Class vouchers_DDB
             Exit Sub
         End Try
 
-        oReturn = Tools.Json_To_Object(sReturnXml, GetType(vouchers_return))
+        Try
+            oReturn = Tools.Json_To_Object(sReturnXml, GetType(vouchers_return))
+        Catch ex As Exception
+            oReturn = New vouchers_return()
+            oReturn.respCode = "JSON_ERROR"
+            oReturn.respDesc = "JSON:" & sReturnXml & ex.Message
+            Exit Sub
+        End Try
 
         If oReturn Is Nothing Then
             oReturn = New vouchers_return()
