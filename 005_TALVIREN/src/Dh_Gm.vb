@@ -234,6 +234,7 @@ Public Class DH_Gm : Implements IDisposable, ITmc_Interface
                         If dTmcTab.Columns.Contains(sKeyWord) Then
                             sKeyWord = getParaValue(sParam, sRow.Item(sKeyWord).ToString)
                         End If
+                        setMeValue(sParam, sKeyWord)
                         sIn = sIn & sParam & ":" & sKeyWord & ","
                     Next
                     ' Removes the trailing comma added after the last pair.
@@ -243,7 +244,6 @@ Public Class DH_Gm : Implements IDisposable, ITmc_Interface
                     ' supdateConfig is applied after the row values, so its settings override
                     ' mapped columns. Properties that neither string names keep their values
                     ' from the previous row.
-                    setValueForStrRow(sIn)
                     setValueForStrRow(supdateConfig)
 
                     ' Plu is the row's sequence number starting at 1. It is set after the
