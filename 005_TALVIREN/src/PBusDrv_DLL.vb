@@ -72,7 +72,7 @@ Public Structure TPLUCluster
     End Sub
 End Structure
 Public Structure THotkeyTable
-    Public Hotkey() As Integer
+    <MarshalAs(UnmanagedType.ByValArray, SizeConst:=84)> Public Hotkey() As Integer
     Public Sub Initialize()
         ' Upper bound 83 gives 84 entries.
         ReDim Hotkey(83)
@@ -94,7 +94,7 @@ Public Class A_DLL_Call
     Public Declare Function PBusTransferHotkey Lib "PBusDrv.dll" (ByRef HotkeyTable As THotkeyTable, ByVal TableIndex As Integer) As Integer
     Public Declare Function PBusPLUToStr Lib "PBusDrv.dll" (ByRef PLU As TPlu, ByVal LPStr As String) As Integer
     Public Declare Function PBusStrToPLU Lib "PBusDrv.dll" (ByVal LPStr As String, ByRef PLU As TPlu) As Integer
-    Declare Function MessageBox Lib "user32.dll" Alias "MessageBox" ( _
+    Declare Function MessageBox Lib "user32.dll" Alias "MessageBoxA" ( _
                     ByVal hwnd As Integer, _
                     ByVal lpText As String, _
                     ByVal lpCaption As String, _
