@@ -295,7 +295,7 @@ Public Class PluStruClass_A
         Dim info As System.Reflection.PropertyInfo = Me.[GetType]().GetProperty(sName, System.Reflection.BindingFlags.IgnoreCase Or System.Reflection.BindingFlags.Public Or System.Reflection.BindingFlags.Instance Or System.Reflection.BindingFlags.SetProperty)
         If info Is Nothing Then Return
         Dim t As Type = info.PropertyType
-        If t Is GetType(Integer) Or t Is GetType(Double) Or t Is GetType(Byte) Or t Is GetType(SByte) Then
+        If t Is GetType(Integer) Then
             info.SetValue(Me, CInt(Val(sValue)), Nothing)
         End If
         If t Is GetType(Double) Then
@@ -580,9 +580,9 @@ Public Class PluStruClass_A
             End If
             s2.WriteLine(sString)
         Catch ex As Exception
-            WriteFile("【WriteFile】" + vbCrLf + ex.Message)
+            System.Diagnostics.Debug.WriteLine("【WriteFile】" + vbCrLf + ex.Message)
             If Not ex.InnerException Is Nothing Then
-                WriteFile("【Inner】" + vbCrLf + ex.InnerException.Message)
+                System.Diagnostics.Debug.WriteLine("【Inner】" + vbCrLf + ex.InnerException.Message)
             End If
         Finally
             If Not s2 Is Nothing Then
@@ -598,9 +598,9 @@ Public Class PluStruClass_A
     Public Function Compare(ByVal x As Object, ByVal y As Object) As Integer Implements ITmc_Interface.Compare
         Dim fx As FileInfo = x
         Dim fy As FileInfo = y
-        ' The Boolean converts to Integer, so this returns -1 when x was written earlier than y
-        ' and 0 otherwise.
-        Return fx.LastWriteTime < fy.LastWriteTime
+        ' Returns a negative value when x was written earlier than y, zero when equal and a
+        ' positive value otherwise.
+        Return fx.LastWriteTime.CompareTo(fy.LastWriteTime)
     End Function
     Private Function getFiles() As Array
         Dim pls As PluStruClass = Nothing
@@ -689,7 +689,7 @@ Public Class PluStruClass_A
         ' Errors while preparing the folder are discarded. Opening the writer below is outside the
         ' Try and raises to the caller.
         Try
-            If My.Computer.FileSystem.DirectoryExists(sSendPath) Then My.Computer.FileSystem.DeleteDirectory(sSendfile, FileIO.DeleteDirectoryOption.DeleteAllContents)
+            If My.Computer.FileSystem.DirectoryExists(sSendPath) Then My.Computer.FileSystem.DeleteDirectory(sSendPath, FileIO.DeleteDirectoryOption.DeleteAllContents)
             My.Computer.FileSystem.CreateDirectory(sSendPath)
             If My.Computer.FileSystem.FileExists(sSendfile) Then My.Computer.FileSystem.DeleteFile(sSendfile)
         Catch ex As Exception
