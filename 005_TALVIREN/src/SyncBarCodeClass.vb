@@ -34,6 +34,7 @@ Public Class SyncBarCodeClass
                     Dim SendOK As Boolean = True
 
                     Dim sr As New System.IO.StreamReader(sSyncFilePath, System.Text.Encoding.Default)
+                    Try
 
                     Dim sLine As String = sr.ReadLine
                     While Not sLine Is Nothing
@@ -62,16 +63,20 @@ Public Class SyncBarCodeClass
 
                         sLine = sr.ReadLine
                     End While
-                    sr.Close()
-                    BarCodeList(i).Disconnect()
+                    Finally
+                        sr.Close()
+                        BarCodeList(i).Disconnect()
+                    End Try
 
                     '写入sBarCodeNo
                     If SendOK Then
                         WriteSendOKBz(sSyncFilePath, BarCodeList(i).BarCodeNo)
                     End If
+                Else
+                    BkedSendOK = False
                 End If
             Next
-            ' A scale that fails to connect leaves this flag set, so the file can be backed up
+            ' A scale that fails to connect clears this flag, so the file is not backed up
             ' without reaching it.
             If BkedSendOK Then
                 BuckUpSendOK(sSyncFilePath)
