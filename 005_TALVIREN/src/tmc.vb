@@ -161,8 +161,8 @@ Public Class BarCode
 
     ''' <summary>
     ''' Opens a connection of its own and stores it in _ConnResult. It returns 1 after the
-    ''' delete succeeds. Otherwise it returns the connect result, or the open handle if the
-    ''' delete throws.
+    ''' delete succeeds. Otherwise it returns the connect result, or 0 after closing the
+    ''' connection if the delete throws.
     ''' </summary>
     Public Function DelAllPlu()
         _ConnResult = DLLCall.Connect(_IpAdd, _Port)
@@ -175,6 +175,7 @@ Public Class BarCode
                 Exit Function
             Catch ex As Exception
                 MsgBox(ex.Message, MsgBoxStyle.OkOnly, "删除PLU失败")
+                Disconnect()
             End Try
         End If
         DelAllPlu = _ConnResult
