@@ -65,6 +65,10 @@ Public Class AccessTests
         Acc.RunSqlIud("update spxx set qty = 3.25 where spno = 'A1'")
         Assert.Equal("3.25", Acc.RunOneOne("select qty from spxx where spname = 'APPLE'", "N"))
         Assert.Equal("spxx", Acc.getTables())
+        ' A date column has neither a length nor a precision: the table still syncs.
+        Acc.RunSqlIud("create table xsrq (ny varchar(10), rq datetime)")
+        Acc.SyncTable(Stru({"xsrq", "ny", "VARCHAR"}, {"xsrq", "rq", "DATETIME"}), "xsrq")
+        Assert.True(Acc.CheckTableExist("xsrq"))
         Acc.Close()
         Acc.CloseAdox()
     End Sub

@@ -917,7 +917,7 @@ Public Class AccessShared
             dNewRow("Field_Name") = dRow("Column_Name")
             dNewRow("Field_Type") = GetAccessDataType(dRow("Data_Type"))
             ''''不管是否存在都填充入长度
-            sNumprecision = IIf(IsDBNull(dRow("Character_MaxiMum_length")), dRow("Numeric_Precision"), dRow("Character_MaxiMum_length"))
+            sNumprecision = IIf(IsDBNull(dRow("Character_MaxiMum_length")), dRow("Numeric_Precision"), dRow("Character_MaxiMum_length")).ToString
             dNewRow("length") = sNumprecision
             dNewRow("Numws") = IIf(IsDBNull(dRow("Numeric_scale")), 0, dRow("Numeric_scale"))
             _TableColumnsList.Rows.Add(dNewRow)
@@ -992,11 +992,13 @@ Public Class AccessShared
         ' therefore exist in the target table under the same name.
         Dim dbEngine As New DAO.DBEngine
         Dim dResult As Boolean = False
-        Dim nNum As Integer = 1
+        Dim nNum As Integer = 0
         Dim nTotal As Integer = dtOutData.Rows.Count
+        Dim opDatabase As DAO.Database = Nothing
+        Dim rset As DAO.Recordset = Nothing
         Try
-            Dim opDatabase As DAO.Database = dbEngine.OpenDatabase(DatabaseFullPath)
-            Dim rset As DAO.Recordset = opDatabase.OpenRecordset(dTableName)
+            opDatabase = dbEngine.OpenDatabase(DatabaseFullPath)
+            rset = opDatabase.OpenRecordset(dTableName)
             Dim fle(dtOutData.Columns.Count - 1) As DAO.Field
             For iCount = 0 To dtOutData.Rows.Count - 1
                 rset.AddNew()
@@ -1014,15 +1016,14 @@ Public Class AccessShared
                 ' 1 is dbUpdateRegular, so each row is saved as it is added.
                 rset.Update(1, False)
                 dResult = True
-                ' nNum starts at 1 and rises after each saved row. The message after the first row
-                ' therefore reads 2/N.
+                ' nNum counts the saved rows. The message after the first row reads 1/N.
                 nNum += 1
                 If setVposShowXx Is Nothing = False Then
                     setVposShowXx.Invoke("全部整理:" & dTableName & "(" + nNum.ToString + "/" + nTotal.ToString + ")")
                 End If
             Next
-            rset.Close()
-            opDatabase.Close()
+            rset.Close() : rset = Nothing
+            opDatabase.Close() : opDatabase = Nothing
             Return True
         Catch ex As Exception
             WriteFile("【MakeRunAllInsert】SynRunSqlMoRe cData" & vbCrLf & ex.Message, "APP")
@@ -1031,6 +1032,8 @@ Public Class AccessShared
             End If
             Return False
         Finally
+            If rset Is Nothing = False Then rset.Close()
+            If opDatabase Is Nothing = False Then opDatabase.Close()
             System.Runtime.InteropServices.Marshal.ReleaseComObject(dbEngine)
             dbEngine = Nothing
         End Try
@@ -1271,8 +1274,10 @@ Public Class AccessShared
             oleComm.ExecuteNonQuery()
             Return True
         Catch ex As Exception
-            oleComm.CommandText = "ROLLBACK"
-            oleComm.ExecuteNonQuery()
+            If oleComm Is Nothing = False Then
+                oleComm.CommandText = "ROLLBACK"
+                oleComm.ExecuteNonQuery()
+            End If
             If ex.InnerException Is Nothing = False Then
                 WriteFile("【Inner】" & vbCrLf & ex.InnerException.Message, "APP")
             End If
@@ -1369,7 +1374,7 @@ Public Class AccessShared
             ' holding the connection open has to reopen it afterwards.
             Me.Close()
             If setVposShowXx Is Nothing = False Then
-                setVposShowXx.Invoke("成功完成:" & dRunTable.TableName & "(" + nNum.ToString + "/" + nTotal.ToString + ")")
+                setVposShowXx.Invoke("成功完成:" & dRunTable.TableName & "(" + nTotal.ToString + "/" + nTotal.ToString + ")")
             End If
 
             Return True
@@ -1798,6 +1803,7 @@ Public Class AccessShared
     Public Function DoesTableExist(ByVal tblName As String, ByVal cnnStr As String) As Boolean
         Dim cnn As New OleDbConnection(cnnStr)
         cnn.Open()
+        Try
         Dim schemaTable As DataTable = cnn.GetSchema("Tables", _
             New String() {Nothing, Nothing, tblName, Nothing})
         If schemaTable.Rows.Count() = 0 Then
@@ -1806,8 +1812,10 @@ Public Class AccessShared
             DoesTableExist = True
         End If
         schemaTable.Dispose()
-        cnn.Close()
-        cnn.Dispose()
+        Finally
+            cnn.Close()
+            cnn.Dispose()
+        End Try
     End Function
 
     ''' <summary>
@@ -1818,6 +1826,7 @@ Public Class AccessShared
       ByVal fldName As String, ByVal cnnStr As String) As Boolean
         Dim cnn As New OleDbConnection(cnnStr)
         cnn.Open()
+        Try
         Dim schemaTable As New DataTable()
         Dim sqlStr As String = "Select TOP 1 * from " & tblName
 
@@ -1831,8 +1840,10 @@ Public Class AccessShared
             DoesFieldExist = True
         End If
         schemaTable.Dispose()
-        cnn.Close()
-        cnn.Dispose()
+        Finally
+            cnn.Close()
+            cnn.Dispose()
+        End Try
     End Function
 #End Region
 
@@ -1849,7 +1860,9 @@ Public Class AccessShared
         Try
             ' Engine Type 5 makes the compacted copy a Jet 4.x database.
             Const EngineType As String = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source={0};Jet OLEDB:Engine Type=5"
-            Dim sTempFile As String = My.Computer.FileSystem.GetTempFileName.Replace(".tmp", ".mdb")
+            Dim sTmpName As String = My.Computer.FileSystem.GetTempFileName
+            My.Computer.FileSystem.DeleteFile(sTmpName)
+            Dim sTempFile As String = sTmpName.Replace(".tmp", ".mdb")
             Dim args() As Object = New Object() {String.Format(EngineType, sPath), String.Format(EngineType, sTempFile)}
 
             oJet.CompactDatabase(args(0), args(1))
@@ -1981,7 +1994,9 @@ Public Class AccessShared
             '先形成连接字符串
             Const strProv As String = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source={0}"
             Const strJetOledbProv As String = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source={0};Jet OLEDB:Engine Type=5"
-            Dim sTempFile As String = My.Computer.FileSystem.GetTempFileName.Replace(".tmp", ".mdb")
+            Dim sTmpName As String = My.Computer.FileSystem.GetTempFileName
+            My.Computer.FileSystem.DeleteFile(sTmpName)
+            Dim sTempFile As String = sTmpName.Replace(".tmp", ".mdb")
 
             '再定义两个字符串变量用于存放连接字符串
             Dim strSrcConn As String = String.Format(strProv, sPath)
