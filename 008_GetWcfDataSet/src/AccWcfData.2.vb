@@ -378,11 +378,23 @@ Partial Public Class AccWcfData
         Dim sLocalVer As String = MicrocodeShared.MicrocodeStrIoClass.GetS.RIni(sVerFile, "ver", "ver", "")
 
         If sLocalVer = "" Then Return True
-        If sVer > sLocalVer Then
+        If IsVerGreater(sVer, sLocalVer) Then
             Return True
         End If
         Return False
 
+    End Function
+    Private Function IsVerGreater(ByVal sVer As String, ByVal sLocalVer As String) As Boolean
+        Dim aVer() As String = sVer.Trim().Split("."c)
+        Dim aLocal() As String = sLocalVer.Trim().Split("."c)
+        For i As Integer = 0 To Math.Max(aVer.Length, aLocal.Length) - 1
+            Dim nVer As Long = 0
+            Dim nLocal As Long = 0
+            If i < aVer.Length AndAlso Not Long.TryParse(aVer(i), nVer) Then Return sVer > sLocalVer
+            If i < aLocal.Length AndAlso Not Long.TryParse(aLocal(i), nLocal) Then Return sVer > sLocalVer
+            If nVer <> nLocal Then Return nVer > nLocal
+        Next
+        Return False
     End Function
     Private Function GetVer(ByVal sVerList As String, ByVal sId As String) As String
         Dim sVer As String = ""
