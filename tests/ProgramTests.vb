@@ -201,6 +201,12 @@ Public Class ProgramTests
         ' a store without a database gets a full rebuild (AccDataAll.Mdb, swapped in by J04), otherwise the changes
         Dim sDb As String = F.Run & "/storeData/" & If(File.Exists(F.Run & "/storeData/AccDataAll.Mdb"), "AccDataAll.Mdb", "AccData.Mdb")
         Assert.Equal(7.5, CDbl(ProgramFixture.Lite(sDb, "select lsj from sc0 where spno = 'J02'")))
+        ' a quote in a key value: the row still reaches the store, which keeps text without quotes
+        If sDb.EndsWith("AccDataAll.Mdb") Then GetS.WIni(F.Run & "/storeSetup/Ts.Ini", "Last", "Mode", "ALLOK") : F.Store.Tick("tmrCheck_Elapsed")
+        ProgramFixture.Sql(F.HoDb, "insert into sc0 (no1, spno, mc, longmc, lsj, onlyid, chgdate, chgtime) values ('0001', 'J02''Q', 'Pear', 'Pear', 3, 'J02''Q', '" & Format(Date.Now, "yyyy-MM-dd") & "', '" & Format(Date.Now, "HH:mm:ss") & "')")
+        Threading.Thread.Sleep(1000) ' Mono's net.tcp listener loses a connection that comes while it closes the last one
+        F.Store.Tick("tmrData_Elapsed")
+        Assert.Equal(1, CInt(ProgramFixture.Lite(F.Run & "/storeData/AccData.Mdb", "select count(*) from sc0 where spno = 'J02Q'")))
     End Sub
 
     ' J03: the sales upload stays behind the dongle check: with no dongle the store does not send and the rows stay.
@@ -238,6 +244,12 @@ Public Class ProgramTests
         Assert.Equal(File.ReadAllBytes(sHo & "AutoRun.Rar"), File.ReadAllBytes(sStore & "AutoRun.Rar"))
         Assert.Equal("2099010101", GetS.RIni(sStore & "Setup.Ini", "ver", "ver", ""))
         Assert.Contains("2099010101", GetS.RIni(sHo & "update.Ini", "Update", "0001_0001", ""))
+        ' versions are numbers: 10 is newer than 9
+        GetS.WIni(sStore & "Setup.Ini", "ver", "ver", "9")
+        File.WriteAllText(sHo & "Setup.Ini", "[SC]" & vbCrLf & "SC=ALL" & vbCrLf & "[Ver]" & vbCrLf & "Ver=10" & vbCrLf)
+        Threading.Thread.Sleep(1000) ' as in J02
+        F.Store.Tick("tmrVerCheck_Elapsed")
+        Assert.Equal("10", GetS.RIni(sStore & "Setup.Ini", "ver", "ver", ""))
     End Sub
 
     ' J06: the tmrCheck tick unpacks the AutoRun package and starts its batch with the paths filled in; a

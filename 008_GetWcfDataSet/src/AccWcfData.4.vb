@@ -173,7 +173,7 @@ Partial Public Class AccWcfData
         Dim ss() As String = s.Split(","c)
         Dim s1 As String = tableSyncWhere
         For Each s2 As String In ss
-            s1 = ReplaceExp(s1, "@" & s2, dRow.Item(s2).ToString)
+            s1 = ReplaceExp(s1, "@" & s2, MakeSqlString(dRow.Item(s2).ToString))
         Next
         Return s1
     End Function
