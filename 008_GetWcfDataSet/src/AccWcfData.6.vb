@@ -222,7 +222,7 @@ Partial Public Class AccWcfData
     Private Sub MakePara()
         Wcfid = MicrocodeStrIoClass.GetS.RIni(_WcfSetupFile, "wcf", "Wcfid", "默认ID")
         dbType = MicrocodeStrIoClass.GetS.RIni(_WcfSetupFile, "wcf", "Dbtype", "Sqlite")
-        WcfName = MicrocodeStrIoClass.GetS.RIni(_WcfSetupFile, "wcf", "Wcfid", "默认名称")
+        WcfName = MicrocodeStrIoClass.GetS.RIni(_WcfSetupFile, "wcf", "WcfName", "默认名称")
         En = MicrocodeStrIoClass.GetS.RIni(_WcfSetupFile, "wcf", "en", "EVLETEC")
         Bz = MicrocodeStrIoClass.GetS.RIni(_WcfSetupFile, "wcf", "Bz", "SC")
         No1 = MicrocodeStrIoClass.GetS.RIni(_WcfSetupFile, "wcf", "No1", "默认")
@@ -303,11 +303,11 @@ Partial Public Class AccWcfData
     End Function
     Public Sub BulkExportToAccess(ByVal dtOutData As DataTable, ByVal DBPath As String, ByVal TableNm As String)
         Dim objDbEngine As DAO.DBEngine
-        Dim rs As DAO.Recordset
-        Dim objDB As DAO.Database
+        Dim rs As DAO.Recordset = Nothing
+        Dim objDB As DAO.Database = Nothing
         Dim Fld As DAO.Field()
         objDbEngine = New DAO.DBEngineClass()
-        Dim TransCount As Integer = 1
+        Dim TransCount As Integer = 0
         Dim TotalCount As Integer = dtOutData.Rows.Count
         Dim bFalg = False
         Try
@@ -333,8 +333,6 @@ Partial Public Class AccWcfData
                 TransCount = TransCount + 1
                 setVposShowXx("全部整理:" & TableNm & "(" & TransCount.ToString & "/" & TotalCount.ToString & ")")
             Next
-            rs.Close()
-            objDB.Close()
             Return
         Catch ex As Exception
             WriteFile(_LogFile, "【MakeRunAllInsert】SynRunSqlMoRe cData" + vbCrLf + ex.Message, "APP")
@@ -343,6 +341,12 @@ Partial Public Class AccWcfData
             End If
             Return
         Finally
+            If rs IsNot Nothing Then
+                rs.Close()
+            End If
+            If objDB IsNot Nothing Then
+                objDB.Close()
+            End If
             System.Runtime.InteropServices.Marshal.ReleaseComObject(objDbEngine)
             objDbEngine = Nothing
         End Try
@@ -397,6 +401,7 @@ Partial Public Class AccWcfData
             If ex.InnerException Is Nothing = False Then
                 WriteFile(_LogFile, "【Inner】" + vbCrLf + ex.InnerException.Message, "APP")
             End If
+            Return ex.Message
         End Try
         Return ""
     End Function
