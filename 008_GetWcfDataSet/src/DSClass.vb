@@ -9,7 +9,7 @@ Public Class DSClass
         Dim objZip As DeflateStream
 
         Try
-            objfileStream = New FileStream(FileName, FileMode.OpenOrCreate)
+            objfileStream = New FileStream(FileName, FileMode.Create)
             objBinary = New BinaryFormatter
             objZip = New DeflateStream(objfileStream, CompressionMode.Compress)
             objZip.BaseStream.Seek(0, SeekOrigin.Begin)
@@ -19,6 +19,11 @@ Public Class DSClass
             objfileStream.Close()
             Serialize = True
         Catch exError As Exception
+            Try
+                If objZip IsNot Nothing Then objZip.Dispose()
+            Catch
+            End Try
+            If objfileStream IsNot Nothing Then objfileStream.Dispose()
             Serialize = False
         End Try
     End Function
@@ -77,13 +82,14 @@ Public Class DSClass
     ''' <remarks></remarks>
     Private Shared Function M_GZipObject(ByVal oMemStrem As MemoryStream, ByVal sFileName As String) As Boolean
         Dim s As Byte() = M_GZipObject(oMemStrem)
-        Dim svrWriteFile As FileStream = New FileStream(sFileName, FileMode.OpenOrCreate)
+        Dim svrWriteFile As FileStream = New FileStream(sFileName, FileMode.Create)
         Try
             svrWriteFile.Write(s, 0, s.Length)
             svrWriteFile.Close()
             svrWriteFile.Dispose()
             M_GZipObject = True
         Catch ex As Exception
+            svrWriteFile.Close()
             MsgBox(ex.Message)
             M_GZipObject = False
         End Try
@@ -201,7 +207,12 @@ Public Class DSClass
             Dim pullSize = BitConverter.ToInt32(size, 0)
             inStream.Position = 0
             Dim decompressBuffer As Byte() = New Byte(((pullSize) - 1)) {}
-            gzipStream.Read(decompressBuffer, 0, pullSize)
+            Dim readTotal As Integer = 0
+            Dim readCount As Integer = -1
+            While readTotal < pullSize AndAlso readCount <> 0
+                readCount = gzipStream.Read(decompressBuffer, readTotal, pullSize - readTotal)
+                readTotal += readCount
+            End While
             Return decompressBuffer
         Catch ex As Exception
             MsgBox(ex.Message)
@@ -258,7 +269,7 @@ Public Class DSClass
             Dim oMemStrem As MemoryStream = Serialize(oObj) '先序列化
             bln = M_GZipObject(oMemStrem, sFileName) '再压缩
             oMemStrem.Dispose()
-            GZipObject = True
+            GZipObject = bln
         Catch ex As Exception
             MsgBox(ex.Message)
             GZipObject = False
@@ -310,7 +321,7 @@ Public Class DSClass
             '下为反序列化
             Dim mStream As MemoryStream = New MemoryStream(oArr)
             Dim _formatter As BinaryFormatter = New BinaryFormatter()
-            Dim oTemp As Object = _formatter.Deserialize(mStream)
+            Dim oTemp As Object = DeSerialize(mStream)
 
             oRect = oTemp
             M_UnGzipObject = oRect
@@ -442,7 +453,12 @@ Public Class DSClass
             Dim originalLength As Integer = BitConverter.ToInt32(size, 0)
             inStream.Position = 0
             Dim buffer As Byte() = New Byte((originalLength - 1)) {}
-            gzipStream.Read(buffer, 0, originalLength)
+            Dim readTotal As Integer = 0
+            Dim readCount As Integer = -1
+            While readTotal < originalLength AndAlso readCount <> 0
+                readCount = gzipStream.Read(buffer, readTotal, originalLength - readTotal)
+                readTotal += readCount
+            End While
             gzipStream.Dispose()
             inStream.Dispose()
             System.IO.File.WriteAllBytes(destDirectory + "\" + destFileName, buffer)
