@@ -226,7 +226,7 @@ Public Class TaskClass
             Case TaskMode.Data
                 _Mode = "AUTO"
             Case TaskMode.ParaAndData
-
+                _Mode = "AUTO"
             Case TaskMode.StruAndParaAndData
                 _Mode = "ALL"
                 _StruVer = "GETANDDATA"
@@ -367,7 +367,10 @@ Public Class TaskClass
             ' If the write fails, the path setting is reset to its default and the stamp is
             ' written to that default instead.
             GetS.WIni(ParaSetupFIle, "AllMode", "DbLastPath", "D:\LastChange")
-            GetS.WIni("D:\LastChange", "ALL", "LastDateTime", sModifyTime)
+            If My.Computer.FileSystem.DirectoryExists("D:\LastChange") = False Then
+                My.Computer.FileSystem.CreateDirectory("D:\LastChange")
+            End If
+            GetS.WIni("D:\LastChange\" + Me._Sc + Me._Bz + ".Ini", "ALL", "LastDateTime", sModifyTime)
         End Try
 
     End Sub
