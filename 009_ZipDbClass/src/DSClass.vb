@@ -580,8 +580,7 @@ Public Class DSClass
 
             sw.WriteLine(sString)
         Catch ex As Exception
-            WriteFile(spath, "【WriteFile】" & vbCrLf & ex.Message)
-            If Not ex.InnerException Is Nothing Then WriteFile(spath, "【Inner】" & vbCrLf & ex.InnerException.Message)
+            Call DSClass.WriteError(ex, "【WriteFile】" & spath)
 
 
         Finally
@@ -637,7 +636,7 @@ Public Class DSClass
     End Function
 
     Public Shared Function objectToFile_NoZip(ByVal objObject As Object, ByVal FileName As String) As Boolean
-        Dim mstream As New FileStream(FileName, FileMode.OpenOrCreate)
+        Dim mstream As New FileStream(FileName, FileMode.Create)
         Dim BinSer As BinaryFormatter
 
         Try
@@ -693,12 +692,12 @@ Public Class DSClass
     ''' <param name="FileName">File the object will be serialized to.</param>
     Public Shared Function ZipSerialize(ByRef objObject As Object, ByVal FileName As String) As Boolean
 
-        Dim Filestr As FileStream
+        Dim Filestr As FileStream = Nothing
         Dim BinSer As BinaryFormatter
         Dim DefCompStrem As DeflateStream
 
         Try
-            Filestr = New FileStream(FileName, FileMode.OpenOrCreate)
+            Filestr = New FileStream(FileName, FileMode.Create)
             BinSer = New BinaryFormatter()
             DefCompStrem = New DeflateStream(Filestr, CompressionMode.Compress)
             DefCompStrem.BaseStream.Seek(0, SeekOrigin.Begin)
@@ -708,6 +707,7 @@ Public Class DSClass
             Filestr.Close()
             Return True
         Catch ex As Exception
+            If Filestr IsNot Nothing Then Filestr.Close()
             Call DSClass.WriteError(ex)
             Return False
         End Try
@@ -777,13 +777,15 @@ Public Class DSClass
         Dim FileStr As FileStream
         Dim result As Byte()
         result = M_GZipObject(oMemStrem)
-        FileStr = New FileStream(sFileName, FileMode.OpenOrCreate)
+        FileStr = New FileStream(sFileName, FileMode.Create)
         Try
             FileStr.Write(result, 0, result.Length)
             FileStr.Close()
             FileStr.Dispose()
             M_GZipObject = True
         Catch ex As Exception
+            FileStr.Close()
+            FileStr.Dispose()
             Call DSClass.WriteError(ex)
             Return False
         End Try
@@ -892,7 +894,12 @@ Public Class DSClass
 
             ReDim destination(0 To sizeData - 1)
 
-            gzStream.Read(destination, 0, sizeData)
+            Dim iRead As Integer = 0
+            Do While iRead < sizeData
+                Dim n As Integer = gzStream.Read(destination, iRead, sizeData - iRead)
+                If n <= 0 Then Exit Do
+                iRead += n
+            Loop
 
             Return destination
         Catch ex As Exception
@@ -936,7 +943,12 @@ Public Class DSClass
 
             ReDim destination(0 To sizeData - 1)
 
-            gzStream.Read(destination, 0, sizeData)
+            Dim iRead As Integer = 0
+            Do While iRead < sizeData
+                Dim n As Integer = gzStream.Read(destination, iRead, sizeData - iRead)
+                If n <= 0 Then Exit Do
+                iRead += n
+            Loop
 
             gzStream.Dispose()
             memStream.Dispose()
@@ -986,7 +998,7 @@ Public Class DSClass
             bRes = M_GZipObject(memStream, sFileName)
 
             memStream.Dispose()
-            Return True
+            Return bRes
         Catch ex As Exception
             Call DSClass.WriteError(ex)
             Return False
