@@ -356,7 +356,7 @@ Partial Public Class DbHelper
                             mPara.Direction = ParameterDirection.Input
                         Case "OUTPUT", "OUT", "O"
                             mPara.Direction = ParameterDirection.Output
-                        Case "IN_OUT", "INOUT", "INPUTOUTPPUT", "IO"
+                        Case "IN_OUT", "INOUT", "INPUTOUTPUT", "INPUTOUTPPUT", "IO"
                             mPara.Direction = ParameterDirection.InputOutput
                         Case "RETURN", "RETURNVALUE", "VALUE"
                             mPara.Direction = ParameterDirection.ReturnValue
