@@ -454,7 +454,16 @@ Imports System.Runtime.Serialization.Formatters.Binary
 	Public Function clone() As CardInfo
 		Dim mstream As New MemoryStream
 		Dim formatter As New BinaryFormatter(Nothing, New System.Runtime.Serialization.StreamingContext(System.Runtime.Serialization.StreamingContextStates.Clone))
-		formatter.Serialize(mstream, Me)
+		Dim hChanging As ValueChangingEventHandler = ValueChangingEvent
+		Dim hChanged As ValueChangedEventHandler = ValueChangedEvent
+		ValueChangingEvent = Nothing
+		ValueChangedEvent = Nothing
+		Try
+			formatter.Serialize(mstream, Me)
+		Finally
+			ValueChangingEvent = hChanging
+			ValueChangedEvent = hChanged
+		End Try
 		mstream.Seek(0, SeekOrigin.Begin)
 		clone = CType(formatter.Deserialize(mstream), CardInfo)
 		mstream.Close()
