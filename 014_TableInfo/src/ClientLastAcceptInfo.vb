@@ -10,8 +10,8 @@ Imports System.Runtime.Serialization.Formatters.Binary
 
     Private _wcfid, _no1, _bz, _lastdate, _lasttime, _chgdate, _chgtime, _onlyid As InfoBase
 
-    Public Event ValueChanging(ByVal FieldName As String, ByVal value As Object)
-    Public Event ValueChanged(ByVal FieldName As String, ByVal value As Object)
+    <NonSerialized()> Public Event ValueChanging(ByVal FieldName As String, ByVal value As Object)
+    <NonSerialized()> Public Event ValueChanged(ByVal FieldName As String, ByVal value As Object)
 
     Public Enum ValueOne As Integer
         Value = 0
