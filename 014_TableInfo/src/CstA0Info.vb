@@ -235,8 +235,9 @@ Public Class CstA0Info
   Public Sub SetDateTime()
     ' The stamp uses the same text shapes as the chgdate and chgtime defaults. The isChanged
     ' flags are cleared right after, so the stamp alone does not mark the record as edited.
-    _chgdate.value = Format(Date.Now, "yyyy-MM-dd")
-    _chgtime.value = Format(Now, "HH:mm:ss")
+    Dim dNow As Date = Date.Now
+    _chgdate.value = Format(dNow, "yyyy-MM-dd")
+    _chgtime.value = Format(dNow, "HH:mm:ss")
 
     _chgdate.isChanged = False
     _chgtime.isChanged = False
@@ -334,7 +335,16 @@ Public Class CstA0Info
     Dim sc As New System.Runtime.Serialization.StreamingContext(System.Runtime.Serialization.StreamingContextStates.Clone)
     Dim formatter As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter(Nothing, sc)
 
-    formatter.Serialize(ms, Me)
+    Dim hChanging As ValueChangingEventHandler = ValueChangingEvent
+    Dim hChanged As ValueChangedEventHandler = ValueChangedEvent
+    ValueChangingEvent = Nothing
+    ValueChangedEvent = Nothing
+    Try
+      formatter.Serialize(ms, Me)
+    Finally
+      ValueChangingEvent = hChanging
+      ValueChangedEvent = hChanged
+    End Try
     ms.Seek(0, System.IO.SeekOrigin.Begin)
 
     ' Deserialize the object from the stream and 
