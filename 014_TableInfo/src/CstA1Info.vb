@@ -597,7 +597,7 @@ Public Class CstA1Info
             If Not prop Is Nothing Then
                 Dim InfoTemp As InfoBase
                 InfoTemp = CType(prop.GetValue(_CstA1Info, Nothing), InfoBase)
-                dRow(InfoTemp.fieldName) = SharedTools.ReturnValue(CType(InfoTemp.value, InfoBase))
+                dRow(InfoTemp.fieldName) = SharedTools.ReturnValue(InfoTemp.value)
             End If
         Next
     End Sub
