@@ -12,8 +12,8 @@ Option Explicit On
     ''' Raised for any column; FieldName carries whatever the column's InfoBase passed with its own
     ''' event.
     ''' </summary>
-    Public Event ValueChanging(ByVal FieldName As String, ByVal value As Object)
-    Public Event ValueChanged(ByVal FieldName As String, ByVal value As Object)
+    <NonSerialized()> Public Event ValueChanging(ByVal FieldName As String, ByVal value As Object)
+    <NonSerialized()> Public Event ValueChanged(ByVal FieldName As String, ByVal value As Object)
     ''' <summary>
     ''' Relays the ValueChanging and ValueChanged events of every InfoBase-valued property through
     ''' this record's own events, so a caller subscribes once instead of once per column. It must
@@ -1510,11 +1510,11 @@ Option Explicit On
     ''' </summary>
     Public Function DeleteString(ByVal sWhere) As String
         Dim sFilter As String
-        ' The test looks for the word WHERE anywhere in the text, ignoring case. So a condition
-        ' that merely contains it, for example "spno in (select spno from t where x=1)", is used
-        ' as it stands, with no Where put in front. An empty sWhere gives "Delete from Sc0 " with
+        ' The test looks for the word WHERE at the start of the text, ignoring case and leading
+        ' spaces. So a condition that merely contains it, for example "spno in (select spno from
+        ' t where x=1)", still gets Where put in front. An empty sWhere gives "Delete from Sc0 " with
         ' no filter, which applies to every row of the table.
-        If Not UCase(sWhere).Contains("WHERE") And sWhere <> "" Then
+        If Not UCase(sWhere).Trim().StartsWith("WHERE") And sWhere <> "" Then
             sFilter = " Where " + sWhere
         Else
             sFilter = sWhere
@@ -1539,7 +1539,7 @@ Option Explicit On
     ''' sWhere Nothing and sWhere "" behave differently. Nothing builds the filter from sFieldList
     ''' and sValueList through SharedTools.GetSelectWhere, while "" adds no filter at all. So
     ''' GetOneString(sSelect, Nothing) reaches GetSelectWhere with two Nothing lists. Non-empty text
-    ''' goes through the same WHERE substring test as DeleteString.
+    ''' goes through a WHERE substring test.
     ''' </summary>
     Private Function GetOne(ByVal sSelect As String, ByVal sWhere As String, ByVal sFieldList As String, ByVal sValueList As String) As String
         Dim sFilter As String = ""
