@@ -668,7 +668,9 @@ Public Property chgmode() As InfoBase
         _chgmode = Value
     End Set
 End Property
+<NonSerialized()> _
 Public Event ValueChanging(ByVal FieldName As String, ByVal value As Object)
+<NonSerialized()> _
 Public Event ValueChanged(ByVal FieldName As String, ByVal value As Object)
 ''' <summary>
 ''' Walks every public property and hooks only the ones holding an InfoBase. Any property that is
