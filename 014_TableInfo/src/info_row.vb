@@ -168,7 +168,7 @@ Imports System
             ' overwritten. ValueChanged receives the incoming value as passed, not the normalised
             ' one. PropertyChanged is raised last.
             RaiseEvent ValueChanging(fieldName, _value) '直接引发事件改变之前保存旧值
-            _value = ReturnValue(Value)
+            _value = IIf(_mustType = "V", ReturnValue(Value), Value)
             RaiseEvent ValueChanged(fieldName, Value) '更新数值及绑定
             BindingChanged("value")
         End Set
@@ -237,7 +237,7 @@ Imports System
         ' passed. Numeric fields get only the number check. Text fields get the required and
         ' length checks.
         If _mustType <> "V" Then
-            If Not IsNumeric(value) Then
+            If Not IsNumeric(_value) AndAlso Not (_value Is Nothing OrElse IsDBNull(_value) OrElse _value.ToString.Trim = "") Then
                 setToControl("[" & _name & "]" & "不是有效的数字", disShowMessageBox, disFocus)
                 Return Me
             End If
@@ -245,7 +245,7 @@ Imports System
         If _mustType = "V" Then
             If _isMustInput Then
                 ' Whitespace-only input counts as empty.
-                If HzLen(_value.ToString.Trim) = 0 Then
+                If HzLen(value.ToString.Trim) = 0 Then
                     setToControl("[" & _name & "]" & "必须输入!!", disShowMessageBox, disFocus)
                     Return Me
                 End If
@@ -254,7 +254,7 @@ Imports System
             If _maxLength > 0 Then
                 ' Length is counted in GB2312 bytes, not characters. "ab中" counts as 4, so a
                 ' Chinese character uses two units of maxLength.
-                If HzLen(_value) > _maxLength Then
+                If HzLen(value) > _maxLength Then
                     setToControl("[" & _name & "]" & "输入太长,输入长度必须小于等于(" & _maxLength.ToString & ")", disShowMessageBox, disFocus)
                     Return Me
                 End If
@@ -278,7 +278,6 @@ Imports System
             If _bindingControl Is Nothing Then Exit Sub
             sName = UCase(_bindingControl.GetType.ToString)
             If sName.Contains("TEXTBOX") Then
-                MsgBox(_bindingControl.GetType.ToString)
                 _bindingControl.Focus()
                 _bindingControl.SelectAll()
             End If
