@@ -380,7 +380,7 @@ Public Class GetDataParaInfo
                 _CanGetData = True
                 _Mode = "ALL"
                 _ForceGetData = True
-            ElseIf _StructureVer.Trim < s.Trim Then
+            ElseIf AccWcfData.IsVerGreater(s, _StructureVer) Then
                 '结构数据更新
                 '强制 加所有
                 Dim sChgMode As String
@@ -416,7 +416,7 @@ Public Class GetDataParaInfo
             _ParaIsNewVer = True
         Else
             s = GetS.RIni(SetupFile, "Ver", "Ver", "")
-            If _ParaVer.Trim < s.Trim Then
+            If AccWcfData.IsVerGreater(s, _ParaVer) Then
                 '参数更新
                 _ParaIsNewVer = True
             End If
@@ -438,7 +438,7 @@ Public Class GetDataParaInfo
         If svar.Trim = "" Then Exit Sub
         Acctools.WriteFile("localVer:" + local_POD_Config_Ver, "APP")
         Acctools.WriteFile("Server_Ver:" + svar, "APP")
-        If local_POD_Config_Ver < svar.Trim Then
+        If AccWcfData.IsVerGreater(svar, local_POD_Config_Ver) Then
             Server_Pod_Download_Rar = server_Pod_RarFile
 
             If Server_Pod_Download_Rar.Trim = "" Then

@@ -384,7 +384,7 @@ Partial Public Class AccWcfData
         Return False
 
     End Function
-    Private Function IsVerGreater(ByVal sVer As String, ByVal sLocalVer As String) As Boolean
+    Public Shared Function IsVerGreater(ByVal sVer As String, ByVal sLocalVer As String) As Boolean
         Dim aVer() As String = sVer.Trim().Split("."c)
         Dim aLocal() As String = sLocalVer.Trim().Split("."c)
         For i As Integer = 0 To Math.Max(aVer.Length, aLocal.Length) - 1
