@@ -160,7 +160,7 @@ Partial Public Class WcfCods
             If UCase(sMode) = "CS" Then
 
                 xsql = "update card set bzcs=bzcs+(" & nJe.ToString & "),sycs=sycs+(" & nJe.ToString & ") where id='" & sIdSql & "'"
-                nEndje = CDec(Val(RunOneOne("select top 1 bzcs from card  where id='" & sIdSql & "'", "N", mdb.Connection)))
+                nEndje = CDec(Val(RunOneOne("select top 1 sycs from card  where id='" & sIdSql & "'", "N", mdb.Connection)))
                 xz = "CS"
                 sTagName = "Sycs"
             End If
@@ -225,7 +225,7 @@ Partial Public Class WcfCods
                     nSyje = CDec(Val(RunOneOne("select top 1 syje from card  where id='" & sIdSql & "'", "N", mdb.Connection)))
                 End If
                 If UCase(sMode) = "CS" Then
-                    nSyje = CDec(Val(RunOneOne("select top 1 bzcs from card  where id='" & sIdSql & "'", "N", mdb.Connection)))
+                    nSyje = CDec(Val(RunOneOne("select top 1 sycs from card  where id='" & sIdSql & "'", "N", mdb.Connection)))
                 End If
                 If UCase(sMode) = "JF" Then
                     nSyje = CDec(Val(RunOneOne("select top 1 Jfds from card  where id='" & sIdSql & "'", "N", mdb.Connection)))
