@@ -607,8 +607,8 @@ Public Class PluStruClass
             stW.WriteLine(sString)
 
         Catch ex As Exception
-            WriteFile("【WriteFile】" & vbCrLf & ex.Message)
-            If Not (ex.InnerException Is Nothing) Then WriteFile("【Inner】" & vbCrLf & ex.InnerException.Message)
+            System.Diagnostics.Debug.WriteLine("【WriteFile】" & vbCrLf & ex.Message)
+            If Not (ex.InnerException Is Nothing) Then System.Diagnostics.Debug.WriteLine("【Inner】" & vbCrLf & ex.InnerException.Message)
         Finally
             If Not (stW Is Nothing) Then
                 stW.Close()
@@ -625,7 +625,7 @@ Public Class PluStruClass
     Public Function Compare(ByVal x As Object, ByVal y As Object) As Integer Implements ITmc_Interface.Compare
         Dim x1 As System.IO.FileInfo = DirectCast(x, System.IO.FileInfo)
         Dim x2 As System.IO.FileInfo = DirectCast(y, System.IO.FileInfo)
-        Return CInt(x1.LastWriteTime < x2.LastWriteTime)
+        Return x1.LastWriteTime.CompareTo(x2.LastWriteTime)
     End Function
 
     Private Function getFiles() As Array
