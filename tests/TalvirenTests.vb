@@ -42,6 +42,11 @@ Public Class TalvirenTests
         Assert.StartsWith(String.Join(vbTab, "0", "Pear", "0", "567890", "0", "300", "1", ""), aLines(1))
         Assert.Contains("PBusTransferFile 127.0.0.1 " & sDir & "/Tmc/Plu.txt -> 2" & vbLf & "  " & aLines(0) & vbLf & "  " & aLines(1) & vbLf, File.ReadAllText(sDir & "/PBusDrv.log"))
         Assert.Equal({"★成功★:Ip=127.0.0.1编号=:1", "■■■失败■■■:Ip=127.0.0.1编号=:2"}, lShow)
+        ' a name with a comma, and a byte-sized setting given as a literal
+        Dim oItems As DataTable = Items()
+        oItems.Rows(0)("mc") = "Apple, red"
+        Assert.Equal("True", oLsx.MakeTmcTextFile(oItems, sDir & "/Tmc/Plu2.txt", "Code:spno,pluName:mc,unitPrice:lsj,WeightUnit:dw,MultiLabel:1", dShow))
+        Assert.StartsWith(String.Join(vbTab, "0", "Apple, red", "0", "123456"), File.ReadAllLines(sDir & "/Tmc/Plu2.txt")(0))
     End Sub
 
     ' DH: mode 1 (5-digit price) writes one fixed-width line per item, numbered from 1.
@@ -51,6 +56,11 @@ Public Class TalvirenTests
         Assert.Equal("True", oDh.MakeTmcTextFile(Items(), sDir & "/Dh/Plu.txt", "Spno:spno,longmc1:mc,Lsj:lsj,spgg:dw", Nothing))
         Assert.Equal({"0001" & "123456" & "01250" & "0" & "000" & "24" & "00000" & "0A" & "AppleB",
                       "0002" & "567890" & "00300" & "1" & "000" & "24" & "00000" & "0A" & "PearB"}, File.ReadAllLines(sDir & "/Dh/Plu.txt"))
+        ' a name with a comma
+        Dim oItems As DataTable = Items()
+        oItems.Rows(0)("mc") = "Apple, red"
+        Assert.Equal("True", oDh.MakeTmcTextFile(oItems, sDir & "/Dh/Plu2.txt", "Spno:spno,longmc1:mc,Lsj:lsj,spgg:dw", Nothing))
+        Assert.EndsWith("0A" & "Apple, reB", File.ReadAllLines(sDir & "/Dh/Plu2.txt")(0))
     End Sub
 
     ' BarCode: the PLU MakePLUInfoFormString makes of a line reaches the scale; deleting all PLUs is recorded.

@@ -373,6 +373,10 @@ Public Class PluStruClass_A
         Try
             For Each dataRow As DataRow In dTmcTab.Rows
                 sString = ""
+                ' Reset for each row so a field missing from this row does not keep the previous
+                ' row's value.
+                Plu.Initialize()
+                InitClass()
                 For Each aRow As String In sTmcRows
                     sParaName = aRow.Split(":")(0)
                     sSendFld = aRow.Split(":")(1)
@@ -382,15 +386,11 @@ Public Class PluStruClass_A
                     If dTmcTab.Columns.Contains(sSendFld) Then
                         sSendFld = getParaValue(sParaName, dataRow(sSendFld).ToString())
                     End If
+                    setMeValue(sParaName, sSendFld)
                     sString += sParaName + ":" + sSendFld + ","
                 Next
                 ' Drops the comma added after the last pair.
                 If sString.Trim().Length > 0 Then sString = Mid(sString, 1, sString.Length - 1)
-                ' Reset for each row so a field missing from this row does not keep the previous
-                ' row's value.
-                Plu.Initialize()
-                InitClass()
-                setValueForStrRow(sString)
                 ' The update config is applied after the row, so any name it sets overrides the
                 ' value taken from the table. Both use the "Name:value,Name:value" form.
                 setValueForStrRow(supdateConfig)
