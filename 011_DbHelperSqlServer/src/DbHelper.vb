@@ -122,10 +122,10 @@ Partial Public Class DbHelper
                 mNewRow.Item("clustered") = "N"
                 mNewRow.Item("unique") = "N"
                 mNewRow.Item("primary") = "N"
-                If sDesc.Contains("CLUSTERED,") Then
+                If sDesc.StartsWith("CLUSTERED") Then
                     mNewRow.Item("CLUSTERED") = "Y"
                 End If
-                If sDesc.Contains("UNIQUE,") Then
+                If sDesc.Contains("UNIQUE") Then
                     mNewRow.Item("UNIQUE") = "Y"
                 End If
                 If sDesc.Contains("PRIMARY KEY") Then
@@ -879,7 +879,7 @@ Partial Public Class DbHelper
         End If
         Dim mCommand As SqlCommand = Nothing
         Dim mDb As Mydb = Nothing
-        Dim sValue As String = ""
+        Dim sValue As Object = ""
         Dim sReturn As String = ""
         mDb = New Mydb(Me.DatabaseFullPath)
         Dim nCol As Short
@@ -928,7 +928,7 @@ Partial Public Class DbHelper
             Throw New ApplicationException("有非法的指令语句请求执行!!")
         End If
         Dim mCommand As SqlCommand = Nothing
-        Dim sValue As String = ""
+        Dim sValue As Object = ""
         Dim sReturn As String = ""
         Dim nCol As Short
         Dim sSqlA(), sOneS As String
@@ -1275,6 +1275,7 @@ Partial Public Class DbHelper
                 Else
                     mReturn.Add(True)
                 End If
+                mReader.Close()
             Next
             Return mReturn
         Catch ex As Exception
@@ -1338,8 +1339,8 @@ Partial Public Class DbHelper
             For Each sOneS In sDyssql
                 If Not sOneS Is Nothing And sOneS <> "" Then
                     mAdp.SelectCommand.CommandText = sOneS
-                    If mTab Is Nothing Then
-                        mTab.Dispose()
+                    If Not mTab Is Nothing Then
+                        mTab = New DataTable
                     End If
                     mAdp.Fill(mTab)
                     If mTab.Rows.Count <= 0 Then
@@ -1545,6 +1546,7 @@ Partial Public Class DbHelper
             End If
             Return mDs
         Catch ex As Exception
+            WriteFile("GetDataSet(DB):" & vbCrLf & ex.Message, "APP")
             Return Nothing
         Finally
             If Not mDb Is Nothing Then
