@@ -419,8 +419,9 @@ Imports System.Runtime.Serialization.Formatters.Binary
 	End Property
 
 	Public Sub SetDateTime()
-		_chgdate.value = Format(System.DateTime.Now, "yyyy-MM-dd")
-		_chgtime.value = Format(Now(), "HH:mm:ss")
+		Dim dNow As Date = Date.Now
+		_chgdate.value = Format(dNow, "yyyy-MM-dd")
+		_chgtime.value = Format(dNow, "HH:mm:ss")
 		_chgdate.isChanged = False
 		_chgtime.isChanged = False
 	End Sub
@@ -574,7 +575,7 @@ Imports System.Runtime.Serialization.Formatters.Binary
 	End Function
 
 	Public Function DeleteString(ByVal sWhere) As String
-		If Not UCase(sWhere).Contains("WHERE") And sWhere <> "" Then
+		If Not UCase(sWhere).Trim().StartsWith("WHERE") And sWhere <> "" Then
 			sWhere = " Where " + sWhere
 		Else
 		End If

@@ -115,8 +115,9 @@ Imports System.Runtime.Serialization.Formatters.Binary
     End Property
 
     Public Sub SetDateTime()
-        _chgdate.value = Format(Date.Now, "yyyy-MM-dd")
-        _chgtime.value = Format(Now, "HH:mm:ss")
+        Dim dNow As Date = Date.Now
+        _chgdate.value = Format(dNow, "yyyy-MM-dd")
+        _chgtime.value = Format(dNow, "HH:mm:ss")
         _chgdate.isChanged = False
         _chgtime.isChanged = False
     End Sub
@@ -271,7 +272,7 @@ Imports System.Runtime.Serialization.Formatters.Binary
     ''' <summary> 删除一条表信息-生成Delete语句sql语句</summary>
     Public Function DeleteString(ByVal sWhere) As String
         Dim sWhere2 As String
-        If Not UCase(sWhere).Contains("WHERE") And sWhere <> "" Then
+        If Not UCase(sWhere).Trim().StartsWith("WHERE") And sWhere <> "" Then
             sWhere2 = " Where " + sWhere
         Else
             sWhere2 = sWhere

@@ -13,8 +13,8 @@ Imports System
 ''' </summary>
 <Serializable()> _
 Public Class Cst0Info
-    Public Event ValueChanging(ByVal FieldName As String, ByVal value As Object)
-    Public Event ValueChanged(ByVal FieldName As String, ByVal value As Object)
+    <NonSerialized()> Public Event ValueChanging(ByVal FieldName As String, ByVal value As Object)
+    <NonSerialized()> Public Event ValueChanged(ByVal FieldName As String, ByVal value As Object)
     ''' <summary>
     ''' The relays to ValueChanging and ValueChanged are attached to these objects only once, in the
     ''' constructors. An InfoBase assigned later through a property setter is not relayed.
@@ -221,8 +221,9 @@ Public Class Cst0Info
     ''' Uses 24-hour time.
     ''' </summary>
     Public Sub SetDateTime()
-        Me._chgdate.value = Format(Date.Now, "yyyy-MM-dd")
-        Me._chgtime.value = Format(Now, "HH:mm:ss")
+        Dim dNow As Date = Date.Now
+        Me._chgdate.value = Format(dNow, "yyyy-MM-dd")
+        Me._chgtime.value = Format(dNow, "HH:mm:ss")
 
         Me._chgdate.isChanged = False
         Me._chgtime.isChanged = False
@@ -386,7 +387,7 @@ Public Class Cst0Info
     ''' </summary>
     Public Function DeleteString(ByVal sWhere) As String
         Dim sWhere_temp As String
-        If Not UCase(sWhere).Contains("WHERE") And sWhere <> "" Then
+        If Not UCase(sWhere).Trim().StartsWith("WHERE") And sWhere <> "" Then
             sWhere_temp = " Where " + sWhere
         Else
             sWhere_temp = sWhere

@@ -26,8 +26,8 @@ Public Class Cst1Info
     Private _chgtime As InfoBase
     Private _chgmode As InfoBase
     Private _onlyid As InfoBase
-    Public Event ValueChanging(ByVal FieldName As String, ByVal value As Object)
-    Public Event ValueChanged(ByVal FieldName As String, ByVal value As Object)
+    <NonSerialized()> Public Event ValueChanging(ByVal FieldName As String, ByVal value As Object)
+    <NonSerialized()> Public Event ValueChanged(ByVal FieldName As String, ByVal value As Object)
     ''' <summary>
     ''' Walks the public properties and subscribes to each one that holds an InfoBase, so every
     ''' column's change events are re-raised by the record. It must run after every field is
@@ -234,8 +234,9 @@ Public Class Cst1Info
         End Set
     End Property
     Public Sub SetDateTime()
-        _chgdate.value = Format(DateTime.Now, "yyyy-MM-dd")
-        _chgtime.value = Format(Now, "HH:mm:ss")
+        Dim dNow As Date = Date.Now
+        _chgdate.value = Format(dNow, "yyyy-MM-dd")
+        _chgtime.value = Format(dNow, "HH:mm:ss")
         ' The change flags are cleared after the assignments so that the stamp is left unflagged
         ' whatever the value setter did.
         _chgdate.isChanged = False
@@ -439,7 +440,7 @@ Public Class Cst1Info
         ' A condition is prefixed with " Where " unless it is empty or already contains WHERE
         ' anywhere, in any case. An empty condition yields a delete with no filter, which covers
         ' every row.
-        If Not UCase(sWhere).Contains("WHERE") And sWhere <> "" Then
+        If Not UCase(sWhere).Trim().StartsWith("WHERE") And sWhere <> "" Then
             sWheres = " Where " + sWhere
         Else
             sWheres = sWhere

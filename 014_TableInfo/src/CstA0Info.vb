@@ -462,7 +462,7 @@ Public Class CstA0Info
   ''' </summary>
   Public Function DeleteString(ByVal sWhere) As String
     Dim sNewWhere As String
-    If Not UCase(sWhere).Contains("WHERE") And sWhere <> "" Then
+    If Not UCase(sWhere).Trim().StartsWith("WHERE") And sWhere <> "" Then
       sNewWhere = " Where " + sWhere
     Else
       sNewWhere = sWhere

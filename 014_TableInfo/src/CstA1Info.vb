@@ -19,8 +19,8 @@ Public Class CstA1Info
     End Enum
 
 
-    Public Event ValueChanging(ByVal FieldName As String, ByVal value As Object)
-    Public Event ValueChanged(ByVal FieldName As String, ByVal value As Object)
+    <NonSerialized()> Public Event ValueChanging(ByVal FieldName As String, ByVal value As Object)
+    <NonSerialized()> Public Event ValueChanged(ByVal FieldName As String, ByVal value As Object)
     ''' <summary>
     ''' Forwards change events only from the field objects present at construction. An InfoBase
     ''' assigned later through a property setter is not hooked up.
@@ -316,8 +316,9 @@ Public Class CstA1Info
     Public Sub SetDateTime()
         ' The formats "yyyy-MM-dd" and 24-hour "HH:mm:ss" match the shapes of the chgdate and
         ' chgtime defaults.
-        _chgdate.value = Format(System.DateTime.Now, "yyyy-MM-dd")
-        _chgtime.value = Format(Now(), "HH:mm:ss")
+        Dim dNow As Date = Date.Now
+        _chgdate.value = Format(dNow, "yyyy-MM-dd")
+        _chgtime.value = Format(dNow, "HH:mm:ss")
         ' The stamps are marked unchanged, so stamping alone does not flag them as edits.
         _chgdate.isChanged = False
         _chgtime.isChanged = False
@@ -459,9 +460,9 @@ Public Class CstA1Info
     End Function
     Public Function DeleteString(ByVal sWhere) As String
         Dim Wh As String
-        ' Adds " Where " only when the text lacks the word WHERE anywhere, in any case. An empty
+        ' Adds " Where " only when the text does not start with the word WHERE, in any case. An empty
         ' string yields a delete with no condition.
-        If Not UCase(sWhere).Contains("WHERE") And sWhere <> "" Then
+        If Not UCase(sWhere).Trim().StartsWith("WHERE") And sWhere <> "" Then
             Wh = " Where " + sWhere
         Else
             Wh = sWhere

@@ -1087,8 +1087,9 @@ Option Explicit On
     ''' keeps the stamp itself from counting as an edit of the record.
     ''' </summary>
     Public Sub SetDateTime()
-        _ChgDate.value = Format(Date.Now, "yyyy-MM-dd")
-        _ChgTime.value = Format(Now, "HH:mm:ss")
+        Dim dNow As Date = Date.Now
+        _ChgDate.value = Format(dNow, "yyyy-MM-dd")
+        _ChgTime.value = Format(dNow, "HH:mm:ss")
         _ChgDate.isChanged = False
         _ChgTime.isChanged = False
     End Sub

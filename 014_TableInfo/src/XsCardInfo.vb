@@ -39,8 +39,8 @@ Public Class XsCardInfo
     Dim _Jfje As InfoBase = New InfoBase("jfje", "jfje", 0.0, "Jfje")
 
 #Region "---发生修改事件---"
-    Public Event ValueChanging(ByVal FieldName As String, ByVal value As Object)
-    Public Event ValueChanged(ByVal FieldName As String, ByVal value As Object)
+    <NonSerialized()> Public Event ValueChanging(ByVal FieldName As String, ByVal value As Object)
+    <NonSerialized()> Public Event ValueChanged(ByVal FieldName As String, ByVal value As Object)
     ''' <summary>
     ''' Handlers are attached only to the InfoBase objects present when this runs. An InfoBase
     ''' assigned later through a property setter raises no class-level events.
@@ -202,8 +202,9 @@ Public Class XsCardInfo
 
     Public Sub SetDateTime()
         ' The date is stored as ten-character year-month-day text and the time as 24-hour text.
-        _chgdate.value = Format(Date.Now, "yyyy-MM-dd")
-        _chgtime.value = Format(Now, "HH:mm:ss")
+        Dim dNow As Date = Date.Now
+        _chgdate.value = Format(dNow, "yyyy-MM-dd")
+        _chgtime.value = Format(dNow, "HH:mm:ss")
         ' The flags are cleared so the automatic stamp does not count as a user change.
         _chgdate.isChanged = False
         _chgtime.isChanged = False
@@ -364,13 +365,13 @@ Public Class XsCardInfo
 
     End Function
     ''' <summary>
-    ''' The " Where " prefix is added only when the text does not already contain WHERE anywhere, in
-    ''' any case, even inside a name or literal. An empty condition produces a delete with no
+    ''' The " Where " prefix is added only when the text does not already start with WHERE, in
+    ''' any case, after leading spaces. An empty condition produces a delete with no
     ''' condition.
     ''' </summary>
     Public Function DeleteString(ByVal sWhere) As String
         Dim sReturn As String
-        If Not UCase(sWhere).Contains("WHERE") And sWhere <> "" Then
+        If Not UCase(sWhere).Trim().StartsWith("WHERE") And sWhere <> "" Then
             sReturn = " Where " + sWhere
         Else
             sReturn = sWhere

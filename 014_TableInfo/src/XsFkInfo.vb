@@ -8,8 +8,8 @@ Public Class XsFkInfo
     ''' <summary>
     ''' Re-raised from every InfoBase property that AddEvent wires up.
     ''' </summary>
-    Public Event ValueChanging(ByVal FieldName As String, ByVal value As Object)
-    Public Event ValueChanged(ByVal FieldName As String, ByVal value As Object)
+    <NonSerialized()> Public Event ValueChanging(ByVal FieldName As String, ByVal value As Object)
+    <NonSerialized()> Public Event ValueChanged(ByVal FieldName As String, ByVal value As Object)
 
     ''' <summary>
     ''' Only properties whose value is an InfoBase are wired. This runs only from the constructors,
@@ -245,8 +245,9 @@ Public Class XsFkInfo
         End Set
     End Property
     Public Sub SetDateTime()
-        _chgdate.value = Format(DateTime.Now, "yyyy-MM-dd")
-        _chgtime.value = Format(Now, "HH:mm:ss")
+        Dim dNow As Date = Date.Now
+        _chgdate.value = Format(dNow, "yyyy-MM-dd")
+        _chgtime.value = Format(dNow, "HH:mm:ss")
         _chgdate.isChanged = False
         ' The flag is cleared after the assignment, whatever the value setter did to it, so the
         ' time stamp is not reported as a pending change.
@@ -402,7 +403,7 @@ Public Class XsFkInfo
         ' The WHERE test is a plain substring check anywhere in the text. For example, "lsh='1'"
         ' becomes " Where lsh='1'". An empty string adds no condition, so the statement covers
         ' every row.
-        If Not UCase(sWhere).Contains("WHERE") And Not sWhere = "" Then
+        If Not UCase(sWhere).Trim().StartsWith("WHERE") And Not sWhere = "" Then
             sRetrunWhere = " Where " + sWhere
         Else
             sRetrunWhere = sWhere

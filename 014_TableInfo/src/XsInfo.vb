@@ -702,8 +702,9 @@ End Sub
 ''' edit. The format gives, for example, "2000-01-01" and "13:05:09" (24-hour clock).
 ''' </summary>
 Public Sub SetDateTime()
-    _chgdate.value = Format(Date.Now, "yyyy-MM-dd")
-    _chgtime.value = Format(Now, "HH:mm:ss")
+    Dim dNow As Date = Date.Now
+    _chgdate.value = Format(dNow, "yyyy-MM-dd")
+    _chgtime.value = Format(dNow, "HH:mm:ss")
     _chgdate.isChanged = False
     _chgtime.isChanged = False
 End Sub
@@ -1001,7 +1002,7 @@ End Function
 ''' </summary>
 Public Function DeleteString(ByVal sWhere) As String
 Dim sSql As String
-If Not UCase(sWhere).Contains("WHERE") And sWhere <> "" Then
+If Not UCase(sWhere).Trim().StartsWith("WHERE") And sWhere <> "" Then
    sSql = " Where " & sWhere
 Else
     sSql = sWhere

@@ -37,8 +37,8 @@ Public Class XsStateInfo
 	Private _chgmod As InfoBase = New InfoBase("chgmod","chgmod", "N", "更新模式", 0, 0)
 	Private _onlyid As InfoBase = New InfoBase("onlyid","onlyid", "", "唯一值", 0, 0)
 	
-    Public Event ValueChanging(ByVal FieldName As String, ByVal value As Object)
-    Public Event ValueChanged(ByVal FieldName As String, ByVal value As Object)
+    <NonSerialized()> Public Event ValueChanging(ByVal FieldName As String, ByVal value As Object)
+    <NonSerialized()> Public Event ValueChanged(ByVal FieldName As String, ByVal value As Object)
 
    
     ''' <summary>
@@ -302,8 +302,9 @@ Public Class XsStateInfo
 
 	Public Sub SetDateTime()
 		' isChanged is cleared afterwards so the automatic stamp is not counted as a user change.
-		_chgdate.value = Format(Date.Now, "yyyy-MM-dd")
-		_chgtime.value = Format(Now(), "HH:mm:ss")
+		Dim dNow As Date = Date.Now
+		_chgdate.value = Format(dNow, "yyyy-MM-dd")
+		_chgtime.value = Format(dNow, "HH:mm:ss")
 		_chgdate.isChanged = False
 		_chgtime.isChanged = False
 	End Sub
@@ -458,9 +459,9 @@ Public Class XsStateInfo
 
 	Function DeleteString(ByVal sWhere) As String
 		Dim sWhereOne As String
-		' A condition containing the text WHERE anywhere, in any case, is used as given. An empty
+		' A condition starting with the text WHERE, in any case, is used as given. An empty
 		' condition gives a delete with no filter, which removes every row of the table.
-		If Not UCase(sWhere).Contains("WHERE") And sWhere <> "" Then
+		If Not UCase(sWhere).Trim().StartsWith("WHERE") And sWhere <> "" Then
 			sWhereOne = " Where " + sWhere
 		Else
 			sWhereOne = sWhere
