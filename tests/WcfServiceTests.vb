@@ -305,7 +305,7 @@ Public Class WcfServiceTests
         Assert.Equal(bRar, oGot.ToArray)
     End Sub
 
-    ' J20 (issue J): two POS clients join; one's message reaches the other through its callback;
+    ' J20: two POS clients join; one's message reaches the other through its callback;
     ' the registry lists both, and one after the other is made to leave.
     <Fact>
     Public Sub J20_ClientRegistryAndMessages()
