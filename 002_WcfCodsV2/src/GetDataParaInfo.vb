@@ -737,9 +737,6 @@ Public Class GetDataParaInfo
             AllTableNames = AllTableNames.Substring(0, AllTableNames.Length - 1)
         End If
 
-        Dim sSelectTableNames As String = AllTableNames
-        GetAllTables()
-        AllTableNames = sSelectTableNames
         GetisNewVer()
     End Sub
 

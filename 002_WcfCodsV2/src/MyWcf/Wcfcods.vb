@@ -175,8 +175,7 @@ Namespace MyWcf
             Dim myguid As Guid = System.Guid.NewGuid()
             Dim sid As String = myguid.ToString
             iMaxBytes = Val(MicrocodeShared.MicrocodeStrIoClass.GetS.RIni(oSendPara.SetupFile, "Rar", "useRarSize", "102400"))
-            Dim sGxRoot As String = Path.GetFullPath(System.AppDomain.CurrentDomain.SetupInformation.ApplicationBase & "Gx\")
-            If Path.GetFullPath(sGxDir).StartsWith(sGxRoot, StringComparison.OrdinalIgnoreCase) = False Then
+            If Not IsInFolder(System.AppDomain.CurrentDomain.SetupInformation.ApplicationBase & "Gx", oSendPara.Bz & "\" & oSendPara.Sc & oSendPara.Skj) Then
                 WriteFile("MakeRarDset 目录无效:" & sGxDir, "APP")
                 Return dReturnDataSet
             End If
