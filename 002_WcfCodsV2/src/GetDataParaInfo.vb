@@ -1737,7 +1737,7 @@ Public Class GetDataParaInfo
             stm1.Close()
             s1 = New MemoryStream(bOut)
             Dim fmter As New BinaryFormatter
-
+            fmter.Binder = New MyWcf.WcfCods.UnZipTableBinder()
             s2 = fmter.Deserialize(s1)
             dataSet1 = CType(s2, DataSet)
             Return dataSet1

@@ -481,6 +481,7 @@ Namespace MyWcf
 
                 sStream = New IO.MemoryStream(b)
                 Formatter2 = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
+                Formatter2.Binder = New UnZipTableBinder()
                 objValue = Formatter2.Deserialize(sStream)
 
                 dTable = DirectCast(objValue, DataTable)

@@ -556,13 +556,13 @@ Namespace MyWcf
             Return oValue
         End Function
 
-        Private NotInheritable Class UnZipTableBinder
+        Friend NotInheritable Class UnZipTableBinder
             Inherits SerializationBinder
 
             Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As Type
                 Dim sAsm As String = New System.Reflection.AssemblyName(assemblyName).Name
                 If sAsm = "System.Data" Then
-                    If typeName = "System.Data.DataTable" OrElse typeName = "System.Data.SerializationFormat" OrElse typeName = "System.Data.PropertyCollection" OrElse typeName = "System.Data.MappingType" OrElse typeName = "System.Data.DataSetDateTime" OrElse typeName.StartsWith("System.Data.SqlTypes.") Then
+                    If typeName = "System.Data.DataTable" OrElse typeName = "System.Data.DataSet" OrElse typeName = "System.Data.SerializationFormat" OrElse typeName = "System.Data.SchemaSerializationMode" OrElse typeName = "System.Data.PropertyCollection" OrElse typeName = "System.Data.MappingType" OrElse typeName = "System.Data.DataSetDateTime" OrElse typeName.StartsWith("System.Data.SqlTypes.") Then
                         Return Type.GetType(typeName & ", " & assemblyName, True)
                     End If
                 ElseIf sAsm = "mscorlib" Then
