@@ -26,6 +26,14 @@ Public Class SqlServerTests
         Dim ds = h.GetDataSet("select * from goods; select spno from goods where lsj > 2", {"all", "dear"})
         Assert.Equal(2, ds.Tables("all").Rows.Count)
         Assert.Equal("001", ds.Tables("dear").Rows(0)("spno"))
+        ' a report's parameter value with a quote
+        h.RunSqlIud("create table webuser(userid varchar(20))")
+        h.RunSqlIud("insert into webuser(userid) values('u1')")
+        Dim sReport As String = IO.Path.GetTempFileName()
+        IO.File.WriteAllText(sReport, "update goods set mc='<@MC>' where spno='002'")
+        h.RunSqlFileReport(sReport, "<@MC>=O'Neil", "u1")
+        IO.File.Delete(sReport)
+        Assert.Equal("O'Neil", h.RunOneOne("select mc from goods where spno='002'"))
     End Sub
 
     <Fact>

@@ -473,7 +473,7 @@ Public Class DbHelper
         For Each sTemp In sParaList.Split(",")
             If sTemp <> "" Then
                 GetPv(sTemp, sP, sV)
-                sString = Replace(sString, "<@" & sP & ">", sV)
+                sString = Replace(sString, "<@" & sP & ">", Replace(sV, "'", "''"))
             End If
         Next
 

@@ -744,7 +744,7 @@ Partial Public Class DbHelper
         For Each sWork In sArray
             If sWork <> "" Then
                 GetPv(sWork, sField, sValue)
-                sString = Replace(sString, sField, sValue)
+                sString = Replace(sString, sField, Replace(sValue, "'", "''"))
             End If
 
         Next
