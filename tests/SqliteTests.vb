@@ -45,6 +45,11 @@ Public Class SqliteTests
         oDb.SyncTable(dStru, "goods")
         oDb.SyncIndex(Indexes(), "goods")
         Assert.True(oDb.CheckTableExist("GOODS"))
+        ' data and sales folders that do not exist yet are made
+        Dim oXs As New sqLiteX.sqLiteX
+        oXs.MakeOtherPath(sDir & "/Data", "store.db", sDir & "/Xs", "xs.db")
+        oXs.SetMode(IAccSqliteInterFace.E_SetMode.Xs)
+        Assert.True(oXs.CreateDB())
         Assert.Equal("mc,lsj", oDb.getIndexFields("goods", "ix_goods_mc"))
         Assert.True(oDb.RunSqlIud("insert into goods(spno, mc) values ('001', 'Tea')"))
         Assert.Equal("1", oDb.getIndexInfos("goods").Select("name='ix_goods_spno'")(0)("unique").ToString)

@@ -123,11 +123,11 @@ Public Class sqLiteX
 
     Public Sub MakeOtherPath(ByVal sDataPath As String, ByVal sDataName As String, ByVal sXsPath As String, ByVal sXsName As String) Implements IAccSqliteInterFace.IDbInterFace.MakeOtherPath
         Select Case My.Computer.FileSystem.DirectoryExists(sDataPath)
-            Case True
+            Case False
                 My.Computer.FileSystem.CreateDirectory(sDataPath)
         End Select
         Select Case My.Computer.FileSystem.DirectoryExists(sXsPath)
-            Case True
+            Case False
                 My.Computer.FileSystem.CreateDirectory(sXsPath)
         End Select
 
