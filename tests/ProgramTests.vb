@@ -305,6 +305,14 @@ Public Class ProgramTests
         Assert.Equal(2, sScale.Split(New String() {"SendLPlu"}, StringSplitOptions.None).Length - 1)
         Assert.Contains("PLUNo=123 UPrice=1250 ItemCode=000123", sScale)
         Assert.False(File.Exists(F.Run & "/storeData/Tmc/Tmz9.txt"))
+        ' one file to one scale: the connection it opened is closed
+        File.WriteAllText(F.Run & "/Tmz10.txt", "PLUNo:7,ItemCode:000007,TxtValue:Fig,UPrice:1,TwsFontSize:16" & vbCrLf)
+        Using oTmc As New TALVIREN.PluStruClass
+            oTmc.sendToTmcOneFile(F.Run & "/Tmz10.txt", "127.0.0.1", "5003", Nothing, False)
+        End Using
+        sScale = File.ReadAllText(F.Run & "/scale.log")
+        Dim sHandle As String = Text.RegularExpressions.Regex.Match(sScale, "ConnectScale 127.0.0.1:5003 -> (\d+)").Groups(1).Value
+        Assert.EndsWith("CloseConnect " & sHandle & vbLf, sScale)
     End Sub
 
     ' J10: a program named in DataChanged.Ini [Kill] Apps is killed on the tmrXs tick, and the request cleared.

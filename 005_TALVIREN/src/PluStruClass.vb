@@ -426,6 +426,7 @@ Public Class PluStruClass
         ' sTmcPort is converted to Integer implicitly. A non-numeric port throws here, outside the
         ' Try.
         Dim Result As Integer = DLLCall.Connect(sTmcIp, sTmcPort)
+        _ConnResult = Result
         Dim iTempSendResult As Integer = 0
         If Result <= 0 Then
             If Not (d_SendShow Is Nothing) Then d_SendShow.Invoke("OPEN", "称连接失败->" & sTmcIp & ":" & sTmcPort)
