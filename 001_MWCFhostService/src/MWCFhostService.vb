@@ -188,7 +188,7 @@ Public Class MWCFhostService
 
     Private Sub LoadSetup()
         Wcfid = MicrocodeShared.MicrocodeStrIoClass.GetS.RIni(sFile, "wcf", "Wcfid", "默认ID")
-        WcfName = MicrocodeShared.MicrocodeStrIoClass.GetS.RIni(sFile, "wcf", "Wcfid", "默认名称")
+        WcfName = MicrocodeShared.MicrocodeStrIoClass.GetS.RIni(sFile, "wcf", "WcfName", "默认名称")
         En = MicrocodeShared.MicrocodeStrIoClass.GetS.RIni(sFile, "wcf", "en", "EVLETEC")
         Bz = MicrocodeShared.MicrocodeStrIoClass.GetS.RIni(sFile, "wcf", "Bz", "SC")
         No1 = MicrocodeShared.MicrocodeStrIoClass.GetS.RIni(sFile, "wcf", "No1", "默认")
@@ -196,7 +196,7 @@ Public Class MWCFhostService
         RemoteServer = MicrocodeShared.MicrocodeStrIoClass.GetS.RIni(sFile, "wcf", "RemoteServer", "")
         WcfPort = MicrocodeShared.MicrocodeStrIoClass.GetS.RIni(sFile, "wcf", "WcfPort", "8525")
 
-        httpPort = MicrocodeShared.MicrocodeStrIoClass.GetS.RIni(sFile, "wcf", "httpPort", "8525")
+        httpPort = MicrocodeShared.MicrocodeStrIoClass.GetS.RIni(sFile, "wcf", "httpPort", "8523")
 
         HostWcfPort = MicrocodeShared.MicrocodeStrIoClass.GetS.RIni(sFile, "wcf", "HostWcfPort", "")
         If HostWcfPort.Trim = "" Then HostWcfPort = WcfPort
