@@ -263,6 +263,10 @@ Public Class ProgramTests
         F.Store.Tick("tmrCheck_Elapsed")
         Assert.Contains("AutoRun/Temp\AutoRun.Temp.bat", F.StoreLog(nLog))
         Assert.Equal("N", GetS.RIni(sStore & "Setup.Ini", "Run", "RunOk", ""))
+        ' a package that cannot be unpacked is not marked as run
+        File.WriteAllText(sStore & "AutoRun.Rar", "not an archive")
+        F.Store.Tick("tmrCheck_Elapsed")
+        Assert.Equal("N", GetS.RIni(sStore & "Setup.Ini", "Run", "RunOk", ""))
     End Sub
 
     ' J07: the tmrCheck tick keeps the newest 5 log folders (ParaSetup.Ini [ACC_Backup] LogFileDays) and today's log.

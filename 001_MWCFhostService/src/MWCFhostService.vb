@@ -1035,7 +1035,7 @@ Public Class MWCFhostService
         End Try
 
         If My.Computer.FileSystem.FileExists(sFolder & "\Run.Ini") = False Then
-            UnZipFile(_UpdatePath & "\AutoRun\AutoRun.Rar", sFolder)
+            If UnZipFile(_UpdatePath & "\AutoRun\AutoRun.Rar", sFolder) = "N" Then Exit Sub
             MicrocodeShared.MicrocodeStrIoClass.GetS.WIni(sFolder & "\Ok.Ini", "OK", "OK", "OK")
         End If
         sRunBat = MicrocodeShared.MicrocodeStrIoClass.GetS.RIni(sFolder & "\Run.Ini", "RunMode", "RunMode", "")
@@ -1176,6 +1176,7 @@ Public Class MWCFhostService
             objStartInfo.WindowStyle = ProcessWindowStyle.Hidden
             obj = Process.Start(objStartInfo)
             obj.WaitForExit()
+            Dim nExitCode As Integer = obj.ExitCode
 
             If Not objStartInfo Is Nothing Then objStartInfo = Nothing
             If Not obj Is Nothing Then
@@ -1185,6 +1186,7 @@ Public Class MWCFhostService
             End If
 
 
+            If nExitCode <> 0 Then Return "N"
             Return "Y"
         Catch ex As Exception
 
