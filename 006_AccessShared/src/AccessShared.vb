@@ -1047,14 +1047,14 @@ Public Class AccessShared
                                       ByVal sTableName As String, ByVal configPath As String) As Boolean Implements IDbInterFace.BulkFromDatatable
         Dim dResult As Boolean = False
         Dim sPath As String = "D:\Imports"
-        ' The file is always written as UTF-16. The CharacterSet=Unicode option is added to the
-        ' import only when ParaSetup.ini has unicode=Y, and the default is "N".
+        ' With unicode=Y in ParaSetup.ini (default "N") the file is written as UTF-16 and the import
+        ' reads it with CharacterSet=Unicode; otherwise both use the ANSI code page.
         Dim sUnicodePrj As String = MicrocodeStrIoClass.GetS.RIni(configPath + "\ParaSetup.ini", "unicode", "unicode", "N")
         Dim sText As String = ""
         If My.Computer.FileSystem.DirectoryExists(sPath) = False Then
             My.Computer.FileSystem.CreateDirectory(sPath)
         End If
-        dResult = DataTable2CSV(dTab, sPath, sTableName)
+        dResult = DataTable2CSV(dTab, sPath, sTableName, If(UCase(sUnicodePrj) = "Y", System.Text.Encoding.Unicode, System.Text.Encoding.Default))
         If dResult = False Then
             If My.Computer.FileSystem.FileExists(sPath _
                                                  & "\" & sTableName & ".txt") Then
@@ -1089,7 +1089,7 @@ Public Class AccessShared
     ''' after cleaning; other columns go through CNT unquoted. For example, a text value a"b with a
     ''' number 5 is written as "ab",5.
     ''' </summary>
-    Private Function DataTable2CSV(ByVal dTab As DataTable, ByVal sPath As String, ByVal sTname As String) As Boolean
+    Private Function DataTable2CSV(ByVal dTab As DataTable, ByVal sPath As String, ByVal sTname As String, ByVal oEncoding As System.Text.Encoding) As Boolean
         If dTab Is Nothing Then Return False
         If dTab.Rows.Count <= 0 Then Return False
         Dim nIfchar As Boolean()
@@ -1109,7 +1109,7 @@ Public Class AccessShared
                 preFix = separator
                 i += 1
             Next
-            writer = New StreamWriter(sFile, False, System.Text.Encoding.Unicode)
+            writer = New StreamWriter(sFile, False, oEncoding)
             writer.WriteLine(builder.ToString())
             Dim data As String = String.Empty
             Dim iRows As Integer = 0

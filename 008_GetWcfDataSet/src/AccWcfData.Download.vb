@@ -652,7 +652,7 @@ gotofin:
         End If
         ' The text file must be named after the table, because the import SQL reads [table.txt]
         ' from the same folder.
-        bRet = DataTable2CSV(dTab, sPath, sTableName)
+        bRet = DataTable2CSV(dTab, sPath, sTableName, If(UCase(strUni) = "Y", System.Text.Encoding.Unicode, System.Text.Encoding.Default))
         '*****************************************************************************************************
         If bRet = False Then
             '出错了，进行处理，可以直接返回False或者继续执行，如果文件已经生成，则再删除对应的文件即可

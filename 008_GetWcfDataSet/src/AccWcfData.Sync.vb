@@ -9,7 +9,7 @@ Partial Public Class AccWcfData
 
 #Region "客户端Service用函数"
 
-    Private Function DataTable2CSV(ByVal dTab As DataTable, ByVal sPath As String, ByVal sTname As String) As Boolean
+    Private Function DataTable2CSV(ByVal dTab As DataTable, ByVal sPath As String, ByVal sTname As String, ByVal oEncoding As System.Text.Encoding) As Boolean
         If dTab Is Nothing Then Return False
         If dTab.Rows.Count <= 0 Then Return False
         Dim sp As String = ","
@@ -32,7 +32,7 @@ Partial Public Class AccWcfData
                 s = sp
                 nCol = nCol + 1
             Next
-            sw = New System.IO.StreamWriter(slf, False, System.Text.Encoding.Unicode)
+            sw = New System.IO.StreamWriter(slf, False, oEncoding)
             sw.WriteLine(sAll.ToString)
             Dim sValue As String = ""
             Dim nn As Integer = 0
