@@ -360,9 +360,8 @@ Module Tools
                 Acctools.WriteFile("【Inner】" + vbCrLf + ex.InnerException.Message, "APP")
             End If
 
-            ' On failure the exception text is returned in place of the body, so callers cannot
-            ' tell it apart from a real response.
-            Return ex.Message
+            ' On failure the exception goes on to the caller, which reports it (vouchers: GET_DATA).
+            Throw
         Finally
             If Not myRequest Is Nothing Then
                 myRequest = Nothing
