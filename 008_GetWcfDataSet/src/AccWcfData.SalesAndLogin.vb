@@ -493,6 +493,7 @@ Partial Public Class AccWcfData
         allList = GetUrlData(sGetServerUrl, sData)
         Dim index As Integer = 0
         For Each MyList As String In allList.Split("!")
+            If MyList.Split(";"c).Length < 2 Then Continue For
             sName = MyList.Split(";"c)(0)
             sIp = MyList.Split(";"c)(1)
             ras.RAcess.Url = sIp
