@@ -374,6 +374,13 @@ Public Class WcfServiceTests
         Assert.Equal(",1", Call_(Function(c) c.RunOneOneS("", "select max(para2) from gmpara where id='T21';select count(*) from gmpara where id='T21'", "V")))
         Assert.Equal("y", Call_(Function(c) c.RunOneOne("", "select para1 from gmpara where id='T21'", "V")))
         Assert.Equal("y", DSClass.UnZipDataTable(Call_(Function(c) c.GetDataTableByBytes("", "select para1 from gmpara where id='T21'"))).Rows(0)("para1"))
+        ' a statement that fails reaches the POS as a fault, here and relayed upstream
+        For Each sGateWay As String In {"", "LANEND"}
+            Dim oPos As WcfProxy.Service1Client = F.Client()
+            Opened(oPos)
+            Assert.ThrowsAny(Of Exception)(Sub() oPos.RunSql(sGateWay, "insert into gmpara (id, nosuchfield) values ('T21', 'x')"))
+            oPos.Abort()
+        Next
         ' relayed upstream (LANEND) over the long connection one call opens and a later call uses
         Assert.Equal("Y", Call_(Function(c) c.CreateLongWcfConnection("LANEND")))
         Assert.Equal("y", Call_(Function(c) c.RunOneOne("LANEND", "select para1 from gmpara where id='T21'", "V")))

@@ -1361,7 +1361,7 @@ Public Class GetDataParaInfo
                 Acctools.WriteFile("【Inner】" + vbCrLf + ex.InnerException.Message, "APP")
 
             End If
-            Exit Sub
+            Throw
         Finally
             If dcods IsNot Nothing Then
                 dcods.Dispose()

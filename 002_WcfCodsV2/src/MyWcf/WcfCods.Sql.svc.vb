@@ -63,6 +63,7 @@ Namespace MyWcf
             Catch ex As Exception
                 WriteFile("RunSqlIud:" & ex.Message, "APP")
                 If Not (ex.InnerException Is Nothing) Then WriteFile("RunSqlIud:" & ex.InnerException.Message, "APP")
+                Throw
             Finally
             End Try
         End Sub
