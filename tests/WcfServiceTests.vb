@@ -399,6 +399,13 @@ Public Class WcfServiceTests
         Assert.Equal("OK", oRet.TableName)
         Assert.Equal("P22", oRet.Select("name = 'spno'")(0)("value"))
         Assert.Equal(3D, CDec(F.Scalar("SELECT pdsl FROM pdinst WHERE spno = 'P22' AND no1 = '0022'")))
+        ' a failed pending-quantity check (its table gone) records no count; a failed count insert answers no "OK"
+        F.Sql("DROP TABLE spwshsl")
+        Assert.Equal("", AsText(Call_(Function(c) c.GetPdInstSpxx("", 2, "N", "690022", "2024-01", "A", "0022", "01", "0007", 3D))))
+        Assert.Equal(1, CInt(F.Scalar("SELECT count(*) FROM pdinst WHERE spno = 'P22'")))
+        F.Sql("CREATE TABLE spwshsl (bz varchar(10), no1 varchar(50), spno varchar(50), sl decimal(18,2))")
+        F.Sql("DROP TABLE pdinst")
+        Assert.Equal("", AsText(Call_(Function(c) c.GetPdInstSpxx("", 2, "N", "690022", "2024-01", "A", "0022", "01", "0007", 3D))))
     End Sub
 
     ' J23: the server's date and time.

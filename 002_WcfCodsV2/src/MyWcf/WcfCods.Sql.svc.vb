@@ -370,6 +370,7 @@ Namespace MyWcf
             Catch ex As Exception
                 WriteFile("GetSpWshSl:" & ex.Message, "APP")
                 If Not (ex.InnerException Is Nothing) Then WriteFile("GetSpWshSl:" & ex.InnerException.Message, "APP")
+                Throw
             Finally
                 If (Not comm Is Nothing) Then
                     comm.Dispose()
@@ -409,6 +410,7 @@ Namespace MyWcf
             Catch ex As Exception
                 WriteFile("PdInstOneSp:" & ex.Message, "APP")
                 If Not (ex.InnerException Is Nothing) Then WriteFile("PdInstOneSp:" & ex.InnerException.Message, "APP")
+                Throw
             Finally
                 If (Not comm Is Nothing) Then
                     comm.Dispose()
