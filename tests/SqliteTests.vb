@@ -60,6 +60,15 @@ Public Class SqliteTests
         Assert.Equal(4, oDb.getFields("goods").Rows.Count)
         Assert.Equal("Tea", oDb.RunOneOne("select mc from goods where spno='001'"))
 
+        ' An index row with no fields drops its index, on this sync and the next; the rows after it are synced.
+        Dim dIndex As DataTable = Indexes()
+        dIndex.Rows(0)("fields") = ""
+        dIndex.Rows.Add("goods", "ix_goods_dw", "N", "N", "N", "dw")
+        oDb.SyncIndex(dIndex, "goods")
+        oDb.SyncIndex(dIndex, "goods")
+        Assert.Equal(0, oDb.getIndexInfos("goods").Select("name='ix_goods_spno'").Length)
+        Assert.Equal("dw", oDb.getIndexFields("goods", "ix_goods_dw"))
+
         ' "F*" form: the structure comes from a data table's own columns.
         Dim dData As New DataTable("price")
         dData.Columns.Add("spno", GetType(String)) : dData.Columns.Add("price", GetType(Decimal))

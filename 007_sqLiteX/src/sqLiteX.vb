@@ -909,15 +909,15 @@ Public Class sqLiteX
 
                 If CheckIndexExist(sTableName, sIndex_Name) Then
                     sIfCheck = CheckIndexAndModify(sTableName, sIndex_Name, sFields, sPrimary, sunique)
-                    ' A mismatched index is dropped and then recreated from the structure row.
-                    ' "NOHAVE" also leads to a create.
+                    ' A mismatched index is dropped and then recreated from the structure row, unless
+                    ' the row has no fields (a drop only). "NOHAVE" also leads to a create.
                     If sIfCheck = "DELETE" Then
                         RunSqlIud("drop index " & sIndex_Name)
                     End If
-                    If sIfCheck <> "OK" Then
+                    If sIfCheck <> "OK" And sFields <> "" Then
                         Me.addIndex(sTableName, sIndex_Name, sFields, sPrimary, sunique)
                     End If
-                Else
+                ElseIf sFields <> "" Then
                     Me.addIndex(sTableName, sIndex_Name, sFields, sPrimary, sunique)
                 End If
             Next
